@@ -161,3 +161,136 @@ Public Class DGVSmartBoxColumn
 End Class
 
 #End Region
+
+''' <summary>
+''' Text cell whose editor is a SmartBox set up from the SmartBoxStructure in the column's Tag.
+''' </summary>
+Public Class DGVSmartBoxCell
+    Inherits DataGridViewTextBoxCell
+
+    Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
+        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+
+        Dim Ctl As DGVSmartBoxEditingControl = CType(DataGridView.EditingControl, DGVSmartBoxEditingControl)
+        ' Settings come from the column Tag, set from SmartGrid.Setup entry 4.
+        If TypeOf OwningColumn.Tag Is SmartBoxStructure Then
+            Ctl.Setup(CType(OwningColumn.Tag, SmartBoxStructure))
+        End If
+        If Value Is Nothing OrElse IsDBNull(Value) Then
+            Ctl.Text = CStr(DefaultNewRowValue)
+        Else
+            Ctl.Text = CStr(Value)
+        End If
+    End Sub
+
+    Public Overrides ReadOnly Property EditType() As Type
+        Get
+            Return GetType(DGVSmartBoxEditingControl)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property ValueType() As Type
+        Get
+            Return GetType(String)
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property DefaultNewRowValue() As Object
+        Get
+            Return ""
+        End Get
+    End Property
+
+End Class
+
+''' <summary>
+''' The SmartBox that a DataGridView hosts while a DGVSmartBoxCell is edited. Its text goes back to
+''' the cell.
+''' </summary>
+Friend Class DGVSmartBoxEditingControl
+    Inherits SmartBox
+    Implements IDataGridViewEditingControl
+
+    Private dataGridViewControl As DataGridView
+    Private valueIsChanged As Boolean = False
+    Private rowIndexNum As Integer
+
+    Public Property EditingControlFormattedValue() As Object Implements IDataGridViewEditingControl.EditingControlFormattedValue
+        Get
+            Return Me.Text
+        End Get
+        Set(ByVal value As Object)
+            Me.Text = CStr(value)
+        End Set
+    End Property
+
+    Public Function GetEditingControlFormattedValue(ByVal context As DataGridViewDataErrorContexts) As Object Implements IDataGridViewEditingControl.GetEditingControlFormattedValue
+        Return Me.Text
+    End Function
+
+    Public Sub ApplyCellStyleToEditingControl(ByVal dataGridViewCellStyle As DataGridViewCellStyle) Implements IDataGridViewEditingControl.ApplyCellStyleToEditingControl
+        Me.Font = dataGridViewCellStyle.Font
+    End Sub
+
+    Public Property EditingControlRowIndex() As Integer Implements IDataGridViewEditingControl.EditingControlRowIndex
+        Get
+            Return rowIndexNum
+        End Get
+        Set(ByVal value As Integer)
+            rowIndexNum = value
+        End Set
+    End Property
+
+    Public Function EditingControlWantsInputKey(ByVal key As Keys, ByVal dataGridViewWantsInputKey As Boolean) As Boolean Implements IDataGridViewEditingControl.EditingControlWantsInputKey
+        ' Caret keys stay in the box. Other keys go to the grid only when the grid asks for them.
+        Select Case key And Keys.KeyCode
+            Case Keys.Left, Keys.Right, Keys.Home, Keys.End
+                Return True
+            Case Else
+                Return Not dataGridViewWantsInputKey
+        End Select
+    End Function
+
+    Public Sub PrepareEditingControlForEdit(ByVal selectAll As Boolean) Implements IDataGridViewEditingControl.PrepareEditingControlForEdit
+        If selectAll Then TextBox.SelectAll()
+    End Sub
+
+    Public ReadOnly Property RepositionEditingControlOnValueChange() As Boolean Implements IDataGridViewEditingControl.RepositionEditingControlOnValueChange
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Property EditingControlDataGridView() As DataGridView Implements IDataGridViewEditingControl.EditingControlDataGridView
+        Get
+            Return dataGridViewControl
+        End Get
+        Set(ByVal value As DataGridView)
+            dataGridViewControl = value
+        End Set
+    End Property
+
+    Public Property EditingControlValueChanged() As Boolean Implements IDataGridViewEditingControl.EditingControlValueChanged
+        Get
+            Return valueIsChanged
+        End Get
+        Set(ByVal value As Boolean)
+            valueIsChanged = value
+        End Set
+    End Property
+
+    Public ReadOnly Property EditingPanelCursor() As Cursor Implements IDataGridViewEditingControl.EditingPanelCursor
+        Get
+            Return MyBase.Cursor
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Typing changes the inner TextBox, so its changes mark the cell dirty for the grid to commit.
+    ''' </summary>
+    Private Sub TextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles TextBox.TextChanged
+        valueIsChanged = True
+        If dataGridViewControl IsNot Nothing Then dataGridViewControl.NotifyCurrentCellDirty(True)
+    End Sub
+
+End Class

@@ -315,7 +315,7 @@ Public Class SmartComboBox
 					If Me.m_DataTable.Columns(i).DataType Is GetType(Date) Then
 						' Date text that does not parse is drawn unformatted.
 						If IsDate(s) Then
-							s = Format(CDate(s), Me.m_Columns(i).FormatStr)
+							s = Strings.Format(CDate(s), Me.m_Columns(i).FormatStr)
 						End If
 					ElseIf Me.m_DataTable.Columns(i).DataType Is GetType(Decimal) Or
 					 Me.m_DataTable.Columns(i).DataType Is GetType(Double) Or
@@ -329,10 +329,10 @@ Public Class SmartComboBox
 						If Val(s) = 0 Then
 							s = ""
 						Else
-							s = Format(Val(s), Me.m_Columns(i).FormatStr)
+							s = Strings.Format(Val(s), Me.m_Columns(i).FormatStr)
 						End If
 					Else
-						s = Format(s, Me.m_Columns(i).FormatStr)
+						s = Strings.Format(s, Me.m_Columns(i).FormatStr)
 					End If
 				End If
 				r.X = XCoord

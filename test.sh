@@ -1,0 +1,22 @@
+#!/usr/bin/env bash
+# Installs what is missing (Debian), builds the solution and the stand-ins, and runs the tests
+# under Mono and Xvfb. Prints "N passed, N failed" at the end.
+set -eu
+cd "$(dirname "$0")"
+need=""
+for p in mono-complete xvfb xauth; do
+  dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
+done
+if [ -n "$need" ]; then
+  apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need >/dev/null
+fi
+dotnet build IXRORIO.slnx -nologo -v q -clp:ErrorsOnly
+runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.22.0/tools/nunit3-console.exe)
+set +e
+xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/bin/Debug/net48/IXRORIO.Tests.dll \
+  --inprocess --noheader --result=TestResult.xml "$@"
+set -e
+passed=$(grep -o '<test-run [^>]*' TestResult.xml | grep -o ' passed="[0-9]*"' | grep -o '[0-9]*')
+failed=$(grep -o '<test-run [^>]*' TestResult.xml | grep -o ' failed="[0-9]*"' | grep -o '[0-9]*')
+echo "$passed passed, $failed failed"
+[ "$failed" = 0 ]
