@@ -42,6 +42,17 @@ Public Module Common
     Public Const TXTDoesNotExist As String = "Does Not Exist"
 
     ''' <summary>
+    ''' Mono's DataGridViewTextBoxCell.InitializeEditingControl puts its own TextBox in place of the
+    ''' cell's EditType control, so under Mono the grid cells skip that base step and hand the grid
+    ''' to their control here instead. Returns False elsewhere.
+    ''' </summary>
+    Friend Function MonoEditingControl(ByVal grid As DataGridView) As Boolean
+        If Type.GetType("Mono.Runtime") Is Nothing Then Return False
+        CType(grid.EditingControl, IDataGridViewEditingControl).EditingControlDataGridView = grid
+        Return True
+    End Function
+
+    ''' <summary>
     ''' Formats as SmartBox does: value right aligned in length characters with decimals places,
     ''' then trimmed. padLeadingZeros pads the result with zeros up to length.
     ''' </summary>

@@ -169,7 +169,7 @@ Public Class DGVSmartBoxCell
     Inherits DataGridViewTextBoxCell
 
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        If Not Common.MonoEditingControl(DataGridView) Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
 
         Dim Ctl As DGVSmartBoxEditingControl = CType(DataGridView.EditingControl, DGVSmartBoxEditingControl)
         ' Settings come from the column Tag, set from SmartGrid.Setup entry 4.

@@ -40,7 +40,7 @@ Public Class DGVSmartComboBoxCell
     ' Passed To The Editing Control's Setup Method.
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As DataGridViewCellStyle)
 
-        MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+        If Not Common.MonoEditingControl(DataGridView) Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
         ' Setup and initial text run only when the column Tag holds a SmartComboBoxStructure.
         ' Otherwise the control keeps whatever setup it had before.
         With DataGridView

@@ -102,14 +102,14 @@ Public Class SmartComboBox
 				If Me.SelectedIndex < 0 Then
 					Return Nothing
 				End If
-				Return Me.m_DataTable.Rows(SelectedIndex).Item(name) '<-- this is the exact syntax for dim x=dt.rows[0].item('abc')
+				Return Me.m_DataView(SelectedIndex).Row.Item(name)
 			Catch ex As Exception
 				Throw New Exception("SmartComboBob.Item().Get: " & ex.Message)
 			End Try
 		End Get
 		Set(value As Object)
 			Try
-				Me.m_DataTable.Rows(Me.SelectedIndex).Item(name) = value
+				Me.m_DataView(Me.SelectedIndex).Row.Item(name) = value
 			Catch ex As Exception
 				Throw New Exception("SmartComboBox.Item().Set" & ex.Message)
 			End Try

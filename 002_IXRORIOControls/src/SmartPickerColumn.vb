@@ -32,7 +32,7 @@ Public Class DGVSmartPickerCell : Inherits DataGridViewTextBoxCell
   End Sub
 
   Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, dataGridViewCellStyle As DataGridViewCellStyle)
-    MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+    If Not Common.MonoEditingControl(DataGridView) Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
 
     ' The cast holds because EditType names this control type.
     Dim richText = CType(DataGridView.EditingControl, DGVSmartPickerEditingControl)
