@@ -11,6 +11,8 @@ if [ -n "$need" ]; then
   apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need >/dev/null
 fi
 dotnet build IXRORIO.slnx -nologo -v q -clp:ErrorsOnly
+# The sound stand-in: ALSA's default device writes to a file.
+export ALSA_CONFIG_PATH="$PWD/stubs/alsa/asound.conf" IXRORIO_SOUND_FILE="$PWD/tests/bin/sound.raw"
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.22.0/tools/nunit3-console.exe)
 set +e
 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/bin/Debug/net48/IXRORIO.Tests.dll \

@@ -1,31 +1,126 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class SmartBoxTests
 
+    Private Host As Form
+
+    <TearDown>
+    Public Sub CloseHost()
+        If Host IsNot Nothing Then Host.Dispose()
+        Host = Nothing
+    End Sub
+
     Private Function NewBox(ByVal struct As SmartBoxStructure) As SmartBox
+        CloseHost()
+        Host = New Form
         Dim Box As New SmartBox
+        Host.Controls.Add(Box)
         Box.Setup(struct)
+        Host.Show()
         Return Box
     End Function
 
+    ''' <summary>
+    ''' Leaves the box as a user would: its TextBox is validated, and any message box is answered
+    ''' and its text kept.
+    ''' </summary>
+    Private Function Leave(ByVal box As SmartBox, ByVal messages As List(Of String), Optional ByVal answer As DialogResult = DialogResult.OK) As Boolean
+        box.Controls("TextBox").Focus()
+        Using Closer As New MsgBoxCloser(answer)
+            Dim Valid As Boolean = Host.ValidateChildren()
+            messages.AddRange(Closer.Texts)
+            Return Valid
+        End Using
+    End Function
+
     <Test>
-    Public Sub StringBoxCasingAndToggleButton()
+    Public Sub CasingAndToggleButton()
         Dim Box As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.StringBox, 30))
-        Box.CharacterCasing = Enums.SmartBoxCharacterCasing.Capitalise
+        Dim Toggle As Button = CType(Box.Controls("Button"), Button)
+        Assert.IsTrue(Toggle.Visible And Toggle.Enabled)
         Box.Text = "JOHN MCDONALD o'neil"
+        Assert.AreEqual("JOHN MCDONALD o'neil", Box.Text)
+        Toggle.PerformClick()
         Assert.AreEqual("John McDonald O'Neil", Box.Text)
+        Toggle.PerformClick()
+        Assert.AreEqual("JOHN MCDONALD O'NEIL", Box.Text)
+        Toggle.PerformClick()
+        Assert.AreEqual("john mcdonald o'neil", Box.Text)
+
+        Box.CharacterCasing = Enums.SmartBoxCharacterCasing.Upper
+        Assert.IsFalse(Toggle.Enabled)
+        Box.Text = "mixed Case"
+        Assert.AreEqual("MIXED CASE", Box.Text)
     End Sub
 
     <Test>
-    Public Sub MinimumValueShowsMessage()
-        Dim Box As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.NumberBox, 6))
-        Box.MinimumValue = 5
-        Box.Text = "3"
-        Using Closer As New MsgBoxCloser
-            Dim Valid As Boolean = CBool(GetType(SmartBox).GetMethod("InputIsValid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Box, Nothing))
-            Assert.IsFalse(Valid)
-            Assert.AreEqual(1, Closer.Texts.Count)
-            StringAssert.Contains(Common.TXTValueIsLess, Closer.Texts(0))
-        End Using
+    Public Sub NumberBoxFormatting()
+        Dim Struct As New SmartBoxStructure(Enums.SmartBoxInputType.NumberBox, 6)
+        Struct.DecimalPlaces = 2
+        Struct.PadLeadingZeros = True
+        Dim Box As SmartBox = NewBox(Struct)
+        Assert.IsFalse(Box.Controls("Button").Visible)
+        Box.Text = "12.346"
+        Assert.AreEqual("012.35", Box.Text)
+        Box.Text = "0"
+        Assert.AreEqual("", Box.Text)
+        Box.ShowZero = True
+        Box.Text = "abc"
+        Assert.AreEqual("000.00", Box.Text)
+    End Sub
+
+    <Test>
+    Public Sub RangeMinutesAndRequiredChecks()
+        Dim Messages As New List(Of String)
+        Dim Struct As New SmartBoxStructure(Enums.SmartBoxInputType.TimeBox, 5)
+        Struct.DecimalPlaces = 2
+        Struct.MinimumValue = 1
+        Dim Box As SmartBox = NewBox(Struct)
+
+        Box.Text = "0.5"
+        Assert.IsFalse(Leave(Box, Messages))
+        StringAssert.Contains(Common.TXTValueIsLess & " 1", Messages.Last)
+        Box.Text = "1.75"
+        Assert.IsFalse(Leave(Box, Messages))
+        StringAssert.Contains(Common.TXTInvalidMinutes, Messages.Last)
+        Box.Text = "99.60"
+        Assert.IsFalse(Leave(Box, Messages))
+        StringAssert.Contains(Common.TXTValueIsGreater & " 99.59", Messages.Last)
+        Box.Text = "1.45"
+        Assert.IsTrue(Leave(Box, Messages))
+        Assert.AreEqual(3, Messages.Count)
+
+        Box.MustMakeEntry = True
+        Box.Text = ""
+        Assert.IsFalse(Leave(Box, Messages))
+        Assert.AreEqual(Common.TXTValueRequired, Messages.Last)
+
+        Dim Text As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.StringBox, 10))
+        Text.MustMakeEntry = True
+        Assert.IsFalse(Leave(Text, Messages))
+        Assert.AreEqual(Common.TXTTextRequired, Messages.Last)
+    End Sub
+
+    <Test>
+    Public Sub HoursBoxOffersMinutesForHalfHours()
+        Dim Messages As New List(Of String)
+        Dim Struct As New SmartBoxStructure(Enums.SmartBoxInputType.HoursBox, 5)
+        Struct.DecimalPlaces = 2
+        Dim Box As SmartBox = NewBox(Struct)
+        Box.Text = "7.5"
+        Assert.IsTrue(Leave(Box, Messages, DialogResult.Yes))
+        StringAssert.Contains("Change It To 7.30", Messages.Single)
+        Assert.AreEqual("7.30", Box.Text)
+
+        Common.WARN50MINS = False
+        Try
+            Box = NewBox(Struct)
+            Box.Text = "7.25"
+            Assert.IsTrue(Leave(Box, Messages, DialogResult.Yes))
+            Assert.AreEqual(1, Messages.Count, "the shared setting turns the offer off")
+            Assert.AreEqual("7.25", Box.Text)
+        Finally
+            Common.WARN50MINS = Nothing
+        End Try
     End Sub
 
 End Class
