@@ -183,7 +183,7 @@ Public NotInheritable Class NetworkInfo
                 Try
                     ' Entries sit back to back, structureSize bytes apart. With 24-byte
                     ' entries in a 32-bit process, entry 2 starts 48 bytes past ptr.
-                    Dim ptrToStuff As New IntPtr(ptr.ToInt32 + structureSize * i)
+                    Dim ptrToStuff As New IntPtr(ptr.ToInt64 + structureSize * i)
                     si = DirectCast(Marshal.PtrToStructure(ptrToStuff, GetType(SERVER_INFO_101)), SERVER_INFO_101)
 
                     ' A DNS failure for one computer is caught below, so the loop moves on to
