@@ -4,7 +4,7 @@
 set -eu
 cd "$(dirname "$0")"
 need=""
-for p in mono-complete xvfb xauth gcc make libx11-dev libxtst-dev; do
+for p in mono-complete xvfb xauth gcc make libx11-dev libxtst-dev unixodbc libsqliteodbc sqlite3; do
   dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then
@@ -13,6 +13,9 @@ fi
 dotnet build IXRORIO.slnx -nologo -v q -clp:ErrorsOnly
 # The sound stand-in: ALSA's default device writes to a file.
 export ALSA_CONFIG_PATH="$PWD/stubs/alsa/asound.conf" IXRORIO_SOUND_FILE="$PWD/tests/bin/sound.raw"
+# The Sage Line 50 stand-in: an ODBC DSN over an SQLite file built from its schema.
+rm -f stubs/sage/sage50.db && sqlite3 stubs/sage/sage50.db < stubs/sage/schema.sql
+export ODBCSYSINI="$PWD/stubs/sage" ODBCINI="$PWD/stubs/sage/odbc.ini"
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.22.0/tools/nunit3-console.exe)
 set +e
 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/bin/Debug/net48/IXRORIO.Tests.dll \
