@@ -46,7 +46,7 @@ Public Class ItFileNameCombo
   End Property
 
   <Browsable(False)> _
-  <EditorBrowsable(ComponentModel.EditorBrowsableState.Never)> _
+  <EditorBrowsable(EditorBrowsableState.Never)> _
   Public Overloads Property DropDownWidth() As Integer
     Get
       Return MyBase.DropDownWidth

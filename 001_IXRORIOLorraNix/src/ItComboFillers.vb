@@ -238,7 +238,22 @@ Public Class ItComboFillers
 
   ' Fills with available local sql servers from the registry
   Public Shared Sub FillLocalSQLServersFromReg(ByVal itComboBox As ItComboBox)
-
+    With itComboBox
+      .DropDownStyle = ComboBoxStyle.DropDown
+      .LimitToList = False
+      ' The blank first row lets the field stay empty.
+      .Rows = 1
+      .Columns(0)(0) = ""
+      ' A machine without SQL Server has no such key, and gets the blank row only.
+      Dim Key As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server")
+      If Key IsNot Nothing Then
+        For Each instance As String In CType(Key.GetValue("InstalledInstances", New String() {}), String())
+          .Rows += 1
+          .Columns(0)(.Rows - 1) = Environment.MachineName & "\" & instance
+        Next
+        Key.Close()
+      End If
+    End With
   End Sub
 
   ' Fills with specific items of a given default value
