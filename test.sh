@@ -16,6 +16,13 @@ export ALSA_CONFIG_PATH="$PWD/stubs/alsa/asound.conf" IXRORIO_SOUND_FILE="$PWD/t
 # The Sage Line 50 stand-in: an ODBC DSN over an SQLite file built from its schema.
 rm -f stubs/sage/sage50.db && sqlite3 stubs/sage/sage50.db < stubs/sage/schema.sql
 export ODBCSYSINI="$PWD/stubs/sage" ODBCINI="$PWD/stubs/sage/odbc.ini"
+# The SQL Server stand-in: TDS on a free loopback port, its data in tests/bin/sqldata.
+rm -rf tests/bin/sqldata tests/bin/sqlserver.port
+mono stubs/SqlServerStandIn/bin/Debug/net48/SqlServerStandIn.exe 0 tests/bin/sqldata > tests/bin/sqlserver.port &
+sqlserver=$!
+trap 'kill $sqlserver 2>/dev/null' EXIT
+for i in $(seq 100); do [ -s tests/bin/sqlserver.port ] && break; sleep 0.1; done
+export IXRORIO_SQL_SERVER="127.0.0.1,$(head -1 tests/bin/sqlserver.port)"
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.22.0/tools/nunit3-console.exe)
 set +e
 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/bin/Debug/net48/IXRORIO.Tests.dll \

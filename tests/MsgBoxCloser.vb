@@ -1,7 +1,8 @@
 Imports System.Reflection
 
 ''' <summary>
-''' Test helper: answers each message box that the code under test shows and keeps its text.
+''' Test helper: answers each message box that the code under test shows and keeps its text, and
+''' accepts each common dialog (a folder browser takes the folder it opened at).
 ''' </summary>
 Public Class MsgBoxCloser
     Implements IDisposable
@@ -20,6 +21,8 @@ Public Class MsgBoxCloser
             If f.GetType.Name = "MessageBoxForm" AndAlso f.Visible Then
                 Texts.Add(CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                 f.DialogResult = Answer
+            ElseIf f.GetType.Name = "DialogForm" AndAlso f.Visible Then
+                f.DialogResult = DialogResult.OK
             End If
         Next
     End Sub
