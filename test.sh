@@ -4,7 +4,7 @@
 set -eu
 cd "$(dirname "$0")"
 need=""
-for p in mono-complete xvfb xauth gcc make libx11-dev libxtst-dev unixodbc libsqliteodbc sqlite3; do
+for p in mono-complete xvfb xauth gcc make libx11-dev libxtst-dev unixodbc libsqliteodbc sqlite3 cups-daemon cups-client; do
   dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then
@@ -23,6 +23,10 @@ sqlserver=$!
 trap 'kill $sqlserver 2>/dev/null' EXIT
 for i in $(seq 100); do [ -s tests/bin/sqlserver.port ] && break; sleep 0.1; done
 export IXRORIO_SQL_SERVER="127.0.0.1,$(head -1 tests/bin/sqlserver.port)"
+# Printers: a CUPS queue (nothing listens at its loopback address; the tests send it no job).
+pgrep -x cupsd >/dev/null || cupsd
+for i in $(seq 50); do lpstat -r >/dev/null 2>&1 && break; sleep 0.1; done
+lpstat -p IXRORIO_Test >/dev/null 2>&1 || lpadmin -p IXRORIO_Test -E -v ipp://127.0.0.1:9/ipp/print -m raw 2>/dev/null
 runner=$(ls ~/.nuget/packages/nunit.consolerunner/3.22.0/tools/nunit3-console.exe)
 set +e
 xvfb-run -a -s "-screen 0 1280x1024x24" mono "$runner" tests/bin/Debug/net48/IXRORIO.Tests.dll \

@@ -1,0 +1,212 @@
+<TestFixture, Apartment(Threading.ApartmentState.STA)>
+Public Class MoreControlsTests
+
+    Private Host As Form
+
+    <SetUp>
+    Public Sub OpenHost()
+        Host = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(600, 400), .BindingContext = New BindingContext}
+        Host.Show()
+    End Sub
+
+    <TearDown>
+    Public Sub CloseHost()
+        Host.Dispose()
+    End Sub
+
+    Private Shared Sub Pump(ByVal milliseconds As Integer)
+        Dim Until As Date = Date.Now.AddMilliseconds(milliseconds)
+        Do While Date.Now < Until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    Private Shared Sub ClickAt(ByVal target As Point)
+        Dim Screen As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
+        Frm.MouseMove((target.X * 65536 + Screen.Width - 1) \ Screen.Width, (target.Y * 65536 + Screen.Height - 1) \ Screen.Height)
+        Frm.MouseClick()
+        Pump(300)
+    End Sub
+
+    <Test>
+    Public Sub SmartComboBoxColourPrinterAndKeyFills()
+        Dim Colours As New SmartComboBox With {.Width = 150}
+        Host.Controls.Add(Colours)
+        Colours.Setup(New SmartComboBoxStructure(Enums.FillWith.KnownColors))
+        Assert.AreEqual("Color", Colours.ValueMember)
+        Colours.SelectedIndex = Colours.FindStringExact("Navy")
+        Assert.AreEqual(Color.Navy.ToArgb, Colours.BackColor.ToArgb)
+        Assert.AreEqual(Color.White, Colours.ForeColor, "light text on a dark colour")
+        Colours.SelectedIndex = Colours.FindStringExact("LightYellow")
+        Assert.AreEqual(Color.Black, Colours.ForeColor)
+
+        Dim Printers As New SmartComboBox With {.Width = 150}
+        Host.Controls.Add(Printers)
+        Printers.Setup(New SmartComboBoxStructure(Enums.FillWith.InstalledPrinters))
+        Assert.AreEqual(300, Printers.Columns(0).Width)
+        Assert.AreNotEqual(-1, Printers.FindStringExact("IXRORIO_Test"), "the CUPS queue that test.sh adds")
+
+        Dim Methods As New KeyedComboBox With {.Width = 150}
+        Host.Controls.Add(Methods)
+        Methods.Setup(New SmartComboBoxStructure(Enums.FillWith.SMTPDeliveryMethod))
+        Assert.IsTrue(Methods.Press("p"c), "a key is matched, not typed")
+        Assert.AreEqual("PickupDirectoryFromIIS", Methods.Text)
+        Methods.Press("s"c)
+        Assert.AreEqual("SpecifiedPickupDirectory", Methods.Text)
+        Methods.AllowInput = True
+        Assert.IsFalse(Methods.Press("n"c))
+    End Sub
+
+    ''' <summary>
+    ''' Presses a key in the box as the keyboard does (Mono's SendKeys needs a window manager).
+    ''' </summary>
+    Private Class KeyedComboBox
+        Inherits SmartComboBox
+        Public Function Press(ByVal key As Char) As Boolean
+            Dim e As New KeyPressEventArgs(key)
+            OnKeyPress(e)
+            Return e.Handled
+        End Function
+    End Class
+
+    <Test>
+    Public Sub SmartFileNameWidensItsListToTheLongestName()
+        Dim Files As New SmartFileName With {.Width = 80, .ListRowHeight = 19}
+        Host.Controls.Add(Files)
+        Files.Items.AddRange(New Object() {"/a.txt", "/a/much/longer/path/name.txt"})
+        Files.Focus()
+        Pump(50)
+        Assert.AreEqual(TextRenderer.MeasureText("/a/much/longer/path/name.txt", Files.Font).Width + 3, Files.DropDownWidth)
+        Files.DropDownWidth = 10
+        Assert.AreEqual(80, Files.DropDownWidth, "never narrower than the box")
+    End Sub
+
+    <Test>
+    Public Sub IXRORIOComboBoxColoursAndColumns()
+        Dim Combo As New IXRORIOComboBox With {.Width = 100, .FocusColor = Color.White}
+        Host.Controls.Add(Combo)
+        Combo.SetupSpecial(IXRORIOComboBox.SpecialFill.AllColors)
+        Dim All As Integer = Combo.Items.Count
+        Combo.SetupSpecial(IXRORIOComboBox.SpecialFill.WebColors)
+        Assert.Less(Combo.Items.Count, All)
+        Assert.AreEqual(-1, Combo.Find("Transparent"))
+        Assert.AreEqual(-1, Combo.Find("Control"), "no system colours among web colours")
+        Assert.AreEqual("Red", Combo.Items(Combo.Find("Red")))
+        Assert.AreEqual(-1, Combo.SelectedIndex)
+
+        Dim dt As New DataTable
+        dt.Columns.Add("Code")
+        dt.Columns.Add("Name")
+        dt.Rows.Add("A", "O'Neil")
+        dt.Rows.Add("B", "Smith")
+        Combo.DataSource = dt
+        Combo.ValueMember = "Code"
+        Combo.DisplayMember = "Name"
+        Combo.Setup(New Object(,) {{"Code", 30, HorizontalAlignment.Left, ""}, {"Name", 40, HorizontalAlignment.Left, ""}})
+        Assert.AreEqual(70, Combo.Columns.Item(1).Width, "the last column takes the rest of the box")
+        Assert.AreEqual(1, Combo.Find("B"))
+        Assert.AreEqual(0, Combo.Find("O'Neil", "Name"))
+    End Sub
+
+    Private Function NewList() As SmartList
+        Dim List As New SmartList With {.Bounds = New Rectangle(10, 10, 400, 200)}
+        Host.Controls.Add(List)
+        Dim dt As New DataTable
+        dt.Columns.Add("Code", GetType(String))
+        dt.Columns.Add("Qty", GetType(Integer))
+        dt.Columns.Add("Price", GetType(Decimal))
+        dt.Rows.Add("b", 9, 0D)
+        dt.Rows.Add("a", 10, 1234.5D)
+        dt.Rows.Add("c", 1, 2.25D)
+        List.Fill(dt)
+        Return List
+    End Function
+
+    <Test>
+    Public Sub SmartListFillSelectAndRemove()
+        Dim List As SmartList = NewList()
+        Assert.AreEqual(New String() {"Code", "Qty", "Price"}, List.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Text).ToArray)
+        Assert.AreEqual("b", List.SelectedValue)
+        Assert.AreEqual("", List.GetValue(0, 2), "a zero shows blank")
+        Assert.AreEqual("1,234.50", List.GetValue(1, "Price"))
+        Assert.IsTrue(List.Find("c"))
+        Assert.AreEqual("1", List.GetValue("Qty"))
+        Assert.IsFalse(List.Find("zz"))
+        List.RemoveSelectedRow()
+        Assert.AreEqual(2, List.Items.Count)
+        Assert.AreEqual("a", List.SelectedValue, "the last row removed selects the new last row")
+
+        Dim ByName As New DataTable
+        ByName.Columns.Add("Code", GetType(String))
+        ByName.Columns.Add("Price", GetType(Decimal))
+        ByName.Rows.Add("x", 5D)
+        List.FillEx(ByName)
+        Assert.AreEqual("x", List.Items(0).Text)
+        Assert.AreEqual("5.00", List.GetValue(0, 1), "Price found by name; Qty, missing, adds no cell")
+    End Sub
+
+    <Test>
+    Public Sub SmartListScrollAndSearch()
+        Dim List As SmartList = NewList()
+        Using Closer As New MsgBoxCloser
+            Assert.IsFalse(List.Scroll(Enums.ToolOption.Prev))
+            Assert.AreEqual("The First Record Is Already Selected", Closer.Texts.Single)
+        End Using
+        Assert.IsTrue(List.Scroll(Enums.ToolOption.Last))
+        Assert.AreEqual("c", List.SelectedValue)
+        Assert.IsTrue(List.Scroll(Enums.ToolOption.Prev))
+        Assert.AreEqual("a", List.SelectedValue)
+
+        Dim Box As New SmartBox With {.Text = "b"}
+        Using Closer As New MsgBoxCloser(DialogResult.Yes)
+            Assert.IsTrue(List.Search(Box))
+            Assert.AreEqual("'b' Not Found, Re-Start From The Top?", Closer.Texts.Single)
+        End Using
+        Assert.AreEqual("b", List.SelectedValue)
+        Box.Text = ""
+        Using Closer As New MsgBoxCloser
+            Assert.IsFalse(List.Search(Box))
+            Assert.AreEqual("You Must Enter Some Text To Search On", Closer.Texts.Single)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub SmartListColumnClickSortsBothWays()
+        Dim List As SmartList = NewList()
+        Pump(200)
+        Dim Header As Point = List.PointToScreen(New Point(List.Columns(0).Width + 20, 8))
+        ClickAt(Header)
+        ' Integers with no format sort as text.
+        Assert.AreEqual(New String() {"1", "10", "9"}, Enumerable.Range(0, 3).Select(Function(r) List.GetValue(r, 1)).ToArray)
+        ClickAt(Header)
+        Assert.AreEqual(SortOrder.Descending, List.SortOrder)
+        Assert.AreEqual(New String() {"9", "10", "1"}, Enumerable.Range(0, 3).Select(Function(r) List.GetValue(r, 1)).ToArray)
+    End Sub
+
+    <Test>
+    Public Sub MarqueeAndProgressBarDraw()
+        Dim Banner As New Marquee With {.Size = New Size(300, 40), .MarqueeText = "WWWW", .ForeColor = Color.Blue, .ShadowColor = Color.Red, .BackColor = Color.White, .Font = New Font("Tahoma", 14)}
+        Banner.ScrollSpeed = 20
+        Assert.AreEqual(10, Banner.ScrollSpeed)
+        Dim Bmp As New Bitmap(300, 40)
+        Banner.DrawToBitmap(Bmp, New Rectangle(0, 0, 300, 40))
+        Assert.IsTrue(ControlsTests.HasColour(Bmp, Color.Blue))
+        Assert.IsTrue(ControlsTests.HasColour(Bmp, Color.Red))
+        Banner.TextShadow = False
+        Banner.DrawToBitmap(Bmp, New Rectangle(0, 0, 300, 40))
+        Assert.IsFalse(ControlsTests.HasColour(Bmp, Color.Red))
+
+        Dim Bar As New SmartProgressBar With {.Size = New Size(200, 20)}
+        Frm.ZeroProgressBar(Bar, 200)
+        Assert.IsTrue(Bar.CustomDraw)
+        Bar.Value = 150
+        Bar.DrawToBitmap(Bmp, New Rectangle(0, 0, 200, 20))
+        Dim Highlight As Integer = SystemColors.Highlight.ToArgb
+        Assert.AreEqual(Highlight, Bmp.GetPixel(140, 3).ToArgb, "75% filled")
+        Assert.AreNotEqual(Highlight, Bmp.GetPixel(160, 3).ToArgb)
+        Bar.Value = 500
+        Assert.AreEqual(200, Bar.Value)
+    End Sub
+
+End Class
