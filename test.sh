@@ -4,7 +4,7 @@
 set -eu
 cd "$(dirname "$0")"
 need=""
-for p in mono-complete xvfb xauth gcc make libx11-dev libxtst-dev unixodbc libsqliteodbc sqlite3 cups-daemon cups-client; do
+for p in mono-complete xvfb xauth gcc make libx11-dev libxtst-dev unixodbc libsqliteodbc sqlite3 cups-daemon cups-client xdotool; do
   dpkg -s "$p" >/dev/null 2>&1 || need="$need $p"
 done
 if [ -n "$need" ]; then

@@ -157,15 +157,38 @@ Public Class LorraNixTests
 
         Combo = Add(New ItComboBox)
         ItComboFillers.FillNumbers(Combo, "1/10/2", "5")
-        Assert.AreEqual(New Object() {"1", "3", "5", "7", "9"}, Enumerable.Range(0, Combo.Rows).Select(Function(r) Combo.Columns(0)(r)).ToArray)
+        Assert.AreEqual(New Object() {"1", "3", "5", "7", "9"}, Column0(Combo))
         Assert.AreEqual("5", Combo.Text)
         ItComboFillers.FillUserOptions(Combo, "A~B")
         Assert.AreEqual(7, Combo.Rows)
 
         Combo = Add(New ItComboBox)
         ItComboFillers.FillEmailMethod(Combo)
-        Assert.AreEqual(New Object() {"MAPI", "Outlook Integration", "SMTP Client"}, Enumerable.Range(0, Combo.Rows).Select(Function(r) Combo.Columns(0)(r)).ToArray)
+        Assert.AreEqual(New Object() {"MAPI", "Outlook Integration", "SMTP Client"}, Column0(Combo))
+        Combo = Add(New ItComboBox)
+        ItComboFillers.FillSQLAuthentication(Combo)
+        Assert.AreEqual(New Object() {"Windows Authentication", "SQL Server Authentication"}, Column0(Combo))
+        Combo = Add(New ItComboBox)
+        ItComboFillers.FillEmailSMTPDeliveryMethods(Combo)
+        Assert.AreEqual(New Object() {"Network", "SpecifiedPickupDirectory", "PickupDirectoryFromIIS"}, Column0(Combo))
+        Combo = Add(New ItComboBox)
+        ItComboFillers.FillPrinters(Combo)
+        Assert.AreEqual("", Combo.Columns(0)(0))
+        Assert.Contains("IXRORIO_Test", Column0(Combo), "the CUPS queue that test.sh adds")
+
+        Combo = Add(New ItComboBox)
+        ItComboFillers.FillNetworkUsers(Combo, 2)
+        Assert.AreEqual(New String() {"PC Name", "Description", "IP Address"}, Combo.Columns.Select(Function(c) c.HeaderText).ToArray)
+        Assert.Contains(Net.Dns.GetHostName, Column0(Combo))
+        Assert.AreEqual(352, Combo.DropDownWidth)
+        Assert.AreEqual(SortIndicator.Ascending, Combo.Columns(0).SortIndicator)
+        Combo.SelectedIndex = 0
+        Assert.AreEqual(Combo.Columns(2)(0), Combo.Text, "the edit area shows EditCol")
     End Sub
+
+    Private Shared Function Column0(ByVal combo As ItComboBox) As Object()
+        Return Enumerable.Range(0, combo.Rows).Select(Function(r) combo.Columns(0)(r)).ToArray
+    End Function
 
     <Test>
     Public Sub LocalSqlServersFromTheRegistry()
@@ -174,7 +197,7 @@ Public Class LorraNixTests
         Key.Close()
         Dim Combo As ItComboBox = Add(New ItComboBox)
         ItComboFillers.FillLocalSQLServersFromReg(Combo)
-        Assert.AreEqual(New Object() {"", Environment.MachineName & "\SQLEXPRESS", Environment.MachineName & "\MSSQLSERVER"}, Enumerable.Range(0, Combo.Rows).Select(Function(r) Combo.Columns(0)(r)).ToArray)
+        Assert.AreEqual(New Object() {"", Environment.MachineName & "\SQLEXPRESS", Environment.MachineName & "\MSSQLSERVER"}, Column0(Combo))
     End Sub
 
 End Class

@@ -2,7 +2,7 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Test helper: answers each message box that the code under test shows and keeps its text, and
-''' accepts each common dialog (a folder browser takes the folder it opened at).
+''' accepts each common dialog, keeping its title (a folder browser takes the folder it opened at).
 ''' </summary>
 Public Class MsgBoxCloser
     Implements IDisposable
@@ -22,6 +22,7 @@ Public Class MsgBoxCloser
                 Texts.Add(CStr(f.GetType.GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                 f.DialogResult = Answer
             ElseIf f.GetType.Name = "DialogForm" AndAlso f.Visible Then
+                Texts.Add(f.Text)
                 f.DialogResult = DialogResult.OK
             End If
         Next

@@ -123,4 +123,35 @@ Public Class SmartBoxTests
         End Try
     End Sub
 
+    <Test>
+    Public Sub FolderBoxBrowsesAndEscapeRestores()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "ixrorio-folder")
+        IO.Directory.CreateDirectory(Folder)
+        Dim Box As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.FolderBox, 200, "Pick A Folder", False))
+        Box.Text = Folder
+        Using Closer As New MsgBoxCloser
+            CType(Box.Controls("Button"), Button).PerformClick()
+            Dim Until As Date = Date.Now.AddSeconds(3)
+            Do While Closer.Texts.Count = 0 AndAlso Date.Now < Until
+                Application.DoEvents()
+            Loop
+            Assert.AreEqual("Browse For Folder", Closer.Texts.Single)
+        End Using
+        Assert.AreEqual(Folder, Box.Text)
+
+        ' A user's Escape, through the X server: the text goes back to what it was on entry.
+        Host.Text = "SmartBoxEscape"
+        Box.Controls("Button").Focus()
+        Box.Controls("TextBox").Focus()
+        Application.DoEvents()
+        Box.Controls("TextBox").Text = "typed"
+        Dim Key As Process = Process.Start("sh", "-c ""xdotool search --name SmartBoxEscape | head -1 | xargs -I{} xdotool windowfocus {} key Escape""")
+        Key.WaitForExit()
+        Dim Wait As Date = Date.Now.AddSeconds(1)
+        Do While Box.Text = "typed" AndAlso Date.Now < Wait
+            Application.DoEvents()
+        Loop
+        Assert.AreEqual(Folder, Box.Text)
+    End Sub
+
 End Class

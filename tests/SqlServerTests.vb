@@ -116,7 +116,8 @@ Public Class SqlServerTests
         Assert.IsFalse(Sql.DbExists)
         Using Closer As New MsgBoxCloser(DialogResult.Yes)
             Assert.AreEqual("C", Sql.LocateDb(Folder, New StatusBarPanel))
-            StringAssert.StartsWith("Create SQL Database In", Closer.Texts.Single)
+            Assert.AreEqual("Browse For Folder", Closer.Texts(0))
+            StringAssert.StartsWith("Create SQL Database In", Closer.Texts(1))
         End Using
         Assert.IsTrue(Sql.DbExists)
         Assert.IsTrue(IO.File.Exists(IO.Path.Combine(Folder, "Shop_log.ldf")))

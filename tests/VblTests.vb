@@ -63,4 +63,85 @@ Public Class VblTests
         Assert.AreEqual("UAE Dirham", Currencies.Select("Code = 'AED'")(0)("Currency"))
     End Sub
 
+    <Test>
+    Public Sub FilesAndTables()
+        Dim FileName As String = Vbl.GetTempFileName("ixrorio-size.txt")
+        Assert.AreEqual(Path.Combine(Path.GetTempPath, "ixrorio-size.txt"), FileName)
+        File.WriteAllText(FileName, New String("x"c, 1234))
+        Assert.AreEqual(1234, Vbl.GetFileSize(FileName))
+        Assert.AreEqual(String.Format("{0:N0} Bytes", 1234), Vbl.FileSize(FileName))
+        Vbl.GetTempFileName("ixrorio-size.txt")
+        Assert.IsFalse(File.Exists(FileName), "an existing file of that name is removed")
+        Assert.IsFalse(File.Exists(Vbl.GetTempFileName))
+
+        Dim Library As String = GetType(Vbl).Assembly.Location
+        Assert.AreEqual("IXRORIO.Controls.dll, v" & FileVersionInfo(Library), Vbl.GetFileVersion(Library, True))
+        Assert.AreEqual("*** Missing ***", Vbl.GetFileVersion("no-such-file.dll", False))
+
+        Dim Writer As New StreamWriter(New MemoryStream)
+        Assert.IsTrue(Vbl.IsSWOpen(Writer))
+        Writer.Close()
+        Assert.IsFalse(Vbl.IsSWOpen(Writer))
+        Assert.IsFalse(Vbl.IsSWOpen(Nothing))
+
+        Assert.AreEqual(0, Vbl.FillTable(Enums.FillWith.Normal).Columns.Count)
+        Assert.AreEqual(New Object() {"SMTP", "Outlook"}, Vbl.FillTable(Enums.FillWith.EmailMethod).Rows.Cast(Of DataRow).Select(Function(r) r(0)).ToArray)
+        Assert.AreEqual(3, Vbl.FillTable(Enums.FillWith.SMTPDeliveryMethod).Rows.Count)
+        Assert.AreEqual("SQL Server Authentication", Vbl.FillTable(Enums.FillWith.SQLAuthentication).Rows(1)(0))
+        Dim Colours As DataRow() = Vbl.FillTable(Enums.FillWith.KnownColors).Select
+        Assert.AreEqual("", Colours(0)(0))
+        Assert.IsTrue(Colours.Any(Function(r) r(0).ToString = "Red"))
+        Assert.IsFalse(Colours.Any(Function(r) r(0).ToString = "Transparent" OrElse r(0).ToString = "Control"))
+        Dim Printers As DataTable = Vbl.FillTable(Enums.FillWith.InstalledPrinters)
+        Assert.AreEqual("", Printers.Rows(0)(0))
+        Assert.IsTrue(Printers.Select.Any(Function(r) r(0).ToString = "IXRORIO_Test"), "the CUPS queue that test.sh adds")
+    End Sub
+
+    Private Shared Function FileVersionInfo(ByVal fileName As String) As String
+        Return Diagnostics.FileVersionInfo.GetVersionInfo(fileName).FileVersion
+    End Function
+
+    <Test>
+    Public Sub SystemQueries()
+        Assert.AreEqual(4, Vbl.AppVersion(True).Split("."c).Length)
+        StringAssert.StartsWith(Vbl.AppVersion & ".", Vbl.AppVersion(True))
+        Assert.AreEqual(GetType(Vbl).Assembly.GetName.Version.ToString, Vbl.AppVersion(True, GetType(Vbl).Assembly))
+        Assert.AreEqual(3, Vbl.ShellAndWait("/bin/sh", "-c ""exit 3"""))
+        Assert.Throws(Of Exception)(Sub() Vbl.ShellAndWait("/no/such/program"))
+        Assert.AreEqual(Net.Sockets.AddressFamily.InterNetwork, Net.IPAddress.Parse(Vbl.GetLocalIPV4).AddressFamily)
+        Assert.IsFalse(Vbl.IsRunningInIDE)
+        Assert.AreEqual(IntPtr.Size = 4 AndAlso Environment.Is64BitOperatingSystem, Vbl.Is64BitSystem)
+        Environment.SetEnvironmentVariable("ProgramFiles(x86)", "/opt/x86")
+        Assert.AreEqual(If(IntPtr.Size = 8, "/opt/x86", Environment.GetEnvironmentVariable("ProgramFiles")), Vbl.ProgramFilesx86)
+        Vbl.ReleaseCOMObject(New Object)
+
+        Dim Mail As String = "SOFTWARE\Clients\Mail"
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Mail, False)
+        Assert.AreEqual("(No Email Client Installed)", Vbl.EmailClient)
+        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Mail).SetValue("", "Mail Reader")
+        Assert.AreEqual("Mail Reader", Vbl.EmailClient)
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree(Mail, False)
+    End Sub
+
+    <Test>
+    Public Sub ResourcesAndSound()
+        Dim Find As Bitmap = Vbl.LoadResourceBmp("Find.png")
+        Assert.AreEqual(New Size(16, 16), Find.Size)
+        Assert.AreEqual(New Size(8, 8), Vbl.ResizeBmp(Find, 0.5).Size)
+        Assert.Throws(Of Exception)(Sub() Vbl.ResizeBmp(Find, 0.01))
+        Dim Missing As Exception = Assert.Throws(Of Exception)(Sub() Vbl.LoadResourceBmp("Nothing.png"))
+        StringAssert.StartsWith("LoadResourceBitmap: Nothing.png", Missing.Message)
+
+        Dim SoundFile As String = Environment.GetEnvironmentVariable("IXRORIO_SOUND_FILE")
+        Assume.That(SoundFile, [Is].Not.Null, "run through test.sh, which sets the sound stand-in")
+        Dim Wave As String = Path.Combine(Path.GetTempPath, "ixrorio-tone.wav")
+        Using Source As Stream = GetType(Vbl).Assembly.GetManifestResourceStream("IXRORIO.Controls.Buzzer.wav"), Target As FileStream = File.Create(Wave)
+            Source.CopyTo(Target)
+        End Using
+        File.Delete(SoundFile)
+        Vbl.PlaySound(Wave, True)
+        Assert.Greater(New FileInfo(SoundFile).Length, 0)
+        Assert.Throws(Of Exception)(Sub() Vbl.PlaySound("/no/such.wav", True))
+    End Sub
+
 End Class
