@@ -23,14 +23,6 @@ Public Class LorraNixTests
         Return combo
     End Function
 
-    Private Shared Sub Pump(ByVal milliseconds As Integer)
-        Dim Until As Date = Date.Now.AddMilliseconds(milliseconds)
-        Do While Date.Now < Until
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
     ''' <summary>
     ''' Drops the list down and clicks a row's check box with the pointer, as a user does.
     ''' </summary>
@@ -38,10 +30,7 @@ Public Class LorraNixTests
         If Not combo.DroppedDown Then combo.DroppedDown = True
         Pump(200)
         Dim Target As Point = combo.PointToScreen(New Point(1 + combo.PreferredRowHeight \ 2, combo.Height + 1 + If(combo.ColumnHeaders, combo.HeaderHeight, 0) + row * combo.PreferredRowHeight + combo.PreferredRowHeight \ 2))
-        Dim Screen As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
-        Frm.MouseMove((Target.X * 65536 + Screen.Width - 1) \ Screen.Width, (Target.Y * 65536 + Screen.Height - 1) \ Screen.Height)
-        Frm.MouseClick()
-        Pump(200)
+        ClickAt(Target)
     End Sub
 
     <Test>

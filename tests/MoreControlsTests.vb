@@ -14,21 +14,6 @@ Public Class MoreControlsTests
         Host.Dispose()
     End Sub
 
-    Private Shared Sub Pump(ByVal milliseconds As Integer)
-        Dim Until As Date = Date.Now.AddMilliseconds(milliseconds)
-        Do While Date.Now < Until
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
-    End Sub
-
-    Private Shared Sub ClickAt(ByVal target As Point)
-        Dim Screen As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
-        Frm.MouseMove((target.X * 65536 + Screen.Width - 1) \ Screen.Width, (target.Y * 65536 + Screen.Height - 1) \ Screen.Height)
-        Frm.MouseClick()
-        Pump(300)
-    End Sub
-
     <Test>
     Public Sub SmartComboBoxColourPrinterAndKeyFills()
         Dim Colours As New SmartComboBox With {.Width = 150}

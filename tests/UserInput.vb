@@ -1,0 +1,25 @@
+''' <summary>
+''' Test helper: what a user does, through the X server (Frm's pointer calls and the user32
+''' stand-in), with the message loop pumped meanwhile.
+''' </summary>
+Public Module UserInput
+
+    Public Sub Pump(ByVal milliseconds As Integer)
+        Dim Until As Date = Date.Now.AddMilliseconds(milliseconds)
+        Do While Date.Now < Until
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    ''' <summary>
+    ''' Moves the pointer to a screen point and clicks the left button.
+    ''' </summary>
+    Public Sub ClickAt(ByVal target As Point)
+        Dim Screen As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
+        Frm.MouseMove((target.X * 65536 + Screen.Width - 1) \ Screen.Width, (target.Y * 65536 + Screen.Height - 1) \ Screen.Height)
+        Frm.MouseClick()
+        Pump(300)
+    End Sub
+
+End Module
