@@ -30,16 +30,25 @@ Friend Class Session
                 Dim Type As Integer
                 Dim Body As Byte() = ReadMessage(Type)
                 If Body Is Nothing Then Exit Do
-                Select Case Type
-                    Case &H12 : Send(PreLogin)
-                    Case &H10 : Send(Login(Body))
-                    Case &H1 : Send(Batch(Body))
-                    Case &H3 : Send(Rpc(Body))
-                    Case Else
-                        Dim w As New TdsWriter
-                        w.Done(TdsWriter.DONETOKEN, If(Type = 6, TdsWriter.DONE_ATTN, 0), 0)
-                        Send(w)
-                End Select
+                Dim Response As TdsWriter
+                Try
+                    Select Case Type
+                        Case &H12 : Response = PreLogin()
+                        Case &H10 : Response = Login(Body)
+                        Case &H1 : Response = Batch(Body)
+                        Case &H3 : Response = Rpc(Body)
+                        Case Else
+                            Response = New TdsWriter
+                            Response.Done(TdsWriter.DONETOKEN, If(Type = 6, TdsWriter.DONE_ATTN, 0), 0)
+                    End Select
+                Catch ex As Exception
+                    ' A request the stand-in cannot read is answered with an error; the connection
+                    ' and the server go on.
+                    Response = New TdsWriter
+                    Response.Error(50000, ex.Message)
+                    Response.Done(TdsWriter.DONETOKEN, TdsWriter.DONE_ERROR, 0)
+                End Try
+                Send(Response)
             Loop
         Catch ex As IOException
         Finally
