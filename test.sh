@@ -16,6 +16,9 @@ export ALSA_CONFIG_PATH="$PWD/stubs/alsa/asound.conf" IXRORIO_SOUND_FILE="$PWD/t
 # The Sage Line 50 stand-in: an ODBC DSN over an SQLite file built from its schema.
 rm -f stubs/sage/sage50.db && sqlite3 stubs/sage/sage50.db < stubs/sage/schema.sql
 export ODBCSYSINI="$PWD/stubs/sage" ODBCINI="$PWD/stubs/sage/odbc.ini"
+# Mono's registry: a store under tests/bin, so a run writes nothing into the machine's.
+export MONO_REGISTRY_PATH="$PWD/tests/bin/registry"
+rm -rf "$MONO_REGISTRY_PATH"
 # The SQL Server stand-in: TDS on a free loopback port, its data in tests/bin/sqldata.
 rm -rf tests/bin/sqldata tests/bin/sqlserver.port
 mono stubs/SqlServerStandIn/bin/Debug/net48/SqlServerStandIn.exe 0 tests/bin/sqldata > tests/bin/sqlserver.port &

@@ -110,9 +110,6 @@ Public Class ControlsTests
         Dim Form As New Form
         Dim Grid As New SmartGrid With {.Dock = DockStyle.Fill}
         Form.Controls.Add(Grid)
-        ' Mono makes a form's BindingContext on first use and then rebinds the grid, which would
-        ' move the current cell while the combo editor binds its list.
-        Form.BindingContext = New BindingContext
         Form.Show()
         Grid.Setup(GridColumns, 2, False, Enums.DGVSpecial.None)
         Grid.CurrentCell = Grid(0, 1)
@@ -130,6 +127,10 @@ Public Class ControlsTests
         Picker.Value = #7/4/2022#
         Assert.IsTrue(Grid.EndEdit())
         Assert.AreEqual(#7/4/2022#, Grid(2, 1).Value)
+        Grid.BeginEdit(True)
+        CType(Grid.EditingControl, SmartPicker).Checked = False
+        Assert.IsTrue(Grid.EndEdit())
+        Assert.AreEqual(DBNull.Value, Grid(2, 1).Value, "an unchecked date")
 
         Grid.CurrentCell = Grid(5, 1)
         Grid.BeginEdit(True)
@@ -138,7 +139,36 @@ Public Class ControlsTests
         Assert.IsTrue(Grid.EndEdit())
         Assert.AreEqual("Alpha", Grid(5, 1).Value)
         Assert.AreEqual("A", Grid(4, 1).Value)
+        Assert.IsNull(Grid(5, 0).Value, "a cell never edited")
         Form.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' A user's clicks and keys, under the message loop: each cell entered takes what is typed.
+    ''' </summary>
+    <Test>
+    Public Sub SmartGridCellsTakeTypedKeys()
+        Dim Form As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(700, 300)}
+        Dim Grid As New SmartGrid With {.Dock = DockStyle.Fill}
+        Form.Controls.Add(Grid)
+        Grid.Setup(GridColumns, 2, False, Enums.DGVSpecial.None)
+        Dim Click As Action(Of Integer, Integer) = Sub(c, r)
+                                                      MoveTo(Grid.PointToScreen(Grid.GetCellDisplayRectangle(c, r, False).Location + New Size(10, 10)))
+                                                      Frm.MouseClick()
+                                                  End Sub
+        Dim Steps As New Queue(Of Action)({
+            Sub() Click(0, 1), Sub() Typing(Form, "type zed"),
+            Sub() Click(5, 1), Sub() Typing(Form, "type c"),
+            Sub() Click(2, 1), Sub() Typing(Form, "key space"),
+            Sub() Click(0, 0), Sub() Form.Close()})
+        Dim Values As Object() = Nothing
+        AddHandler Form.FormClosing, Sub() Values = {Grid(0, 1).Value, Grid(5, 1).Value, Grid(4, 1).Value, TypeOf Grid(2, 1).Value Is Date, Grid(5, 0).Value}
+        Dim Ticker As New Timer With {.Interval = 500}
+        AddHandler Ticker.Tick, Sub() Steps.Dequeue()()
+        AddHandler Form.Shown, Sub() Ticker.Start()
+        Application.Run(Form)
+        Ticker.Dispose()
+        Assert.AreEqual(New Object() {"zed", "Charlie", "C", True, Nothing}, Values, "typed name, picked person and its code, date checked by its space key, and a cell never edited")
     End Sub
 
 End Class

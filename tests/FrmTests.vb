@@ -34,6 +34,10 @@ Public Class FrmTests
         Vbl.PlaySound(Enums.StandardSound.Buzzer, True)
         ' The device writes whole buffers while it plays; the last part follows when it closes.
         Assert.Greater(New IO.FileInfo(SoundFile).Length, 0)
+        IO.File.Delete(SoundFile)
+        Vbl.PlaySound(Enums.StandardSound.Buzzer, False)
+        Pump(1500)
+        Assert.Greater(New IO.FileInfo(SoundFile).Length, 0, "played in the background")
     End Sub
 
     <Test>

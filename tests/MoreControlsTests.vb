@@ -5,7 +5,7 @@ Public Class MoreControlsTests
 
     <SetUp>
     Public Sub OpenHost()
-        Host = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(600, 400), .BindingContext = New BindingContext}
+        Host = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(600, 400)}
         Host.Show()
     End Sub
 
@@ -41,6 +41,13 @@ Public Class MoreControlsTests
         Assert.AreEqual("SpecifiedPickupDirectory", Methods.Text)
         Methods.AllowInput = True
         Assert.IsFalse(Methods.Press("n"c))
+
+        Dim Countries As New SmartComboBox With {.Width = 150}
+        Host.Controls.Add(Countries)
+        Countries.Setup(New SmartComboBoxStructure(Enums.FillWith.Countries))
+        Assert.AreEqual(247, Countries.Items.Count)
+        Countries.Setup(Enums.FillWith.CurrencyCodes)
+        Assert.AreEqual(167, Countries.Items.Count)
     End Sub
 
     ''' <summary>
@@ -79,6 +86,11 @@ Public Class MoreControlsTests
         Assert.AreEqual(-1, Combo.Find("Control"), "no system colours among web colours")
         Assert.AreEqual("Red", Combo.Items(Combo.Find("Red")))
         Assert.AreEqual(-1, Combo.SelectedIndex)
+        Dim Changes As Integer = 0
+        AddHandler Combo.SelectedIndexChanged, Sub() Changes += 1
+        Combo.SelectedIndex = Combo.Find("Red")
+        Combo.SelectedIndex = Combo.Find("Navy")
+        Assert.AreEqual(2, Changes, "a program's handler hears each selection")
 
         Dim dt As New DataTable
         dt.Columns.Add("Code")
@@ -182,7 +194,8 @@ Public Class MoreControlsTests
         Banner.DrawToBitmap(Bmp, New Rectangle(0, 0, 300, 40))
         Assert.IsFalse(ControlsTests.HasColour(Bmp, Color.Red))
 
-        Dim Bar As New SmartProgressBar With {.Size = New Size(200, 20)}
+        Dim Bar As New SmartProgressBar With {.Bounds = New Rectangle(10, 10, 200, 20)}
+        Host.Controls.Add(Bar)
         Frm.ZeroProgressBar(Bar, 200)
         Assert.IsTrue(Bar.CustomDraw)
         Bar.Value = 150
@@ -192,6 +205,72 @@ Public Class MoreControlsTests
         Assert.AreNotEqual(Highlight, Bmp.GetPixel(160, 3).ToArgb)
         Bar.Value = 500
         Assert.AreEqual(200, Bar.Value)
+        Bar.Value = 50
+        Pump(200)
+        Dim Shown As Integer() = Pixels(Screenshot(Bar))
+        Bar.Refresh()
+        Assert.AreEqual(Pixels(Screenshot(Bar)), Shown, "the screen showed 25%, not the percentage before")
+    End Sub
+
+    Private Function Screenshot(ByVal ctl As Control) As Bitmap
+        Dim Shot As New Bitmap(ctl.Width, ctl.Height)
+        Using g As Graphics = Graphics.FromImage(Shot)
+            g.CopyFromScreen(ctl.PointToScreen(Point.Empty), Point.Empty, ctl.Size)
+        End Using
+        Return Shot
+    End Function
+
+    Private Function Pixels(ByVal bmp As Bitmap) As Integer()
+        Return Enumerable.Range(0, bmp.Width * bmp.Height).Select(Function(i) bmp.GetPixel(i Mod bmp.Width, i \ bmp.Width).ToArgb).ToArray
+    End Function
+
+    ''' <summary>
+    ''' A SmartFileName as a form's designer sets it up.
+    ''' </summary>
+    Private Function DesignedFileName() As SmartFileName
+        Return New SmartFileName With {.DropDownStyle = ComboBoxStyle.DropDownList, .DrawMode = DrawMode.OwnerDrawVariable, .ItemHeight = 15, .ListRowHeight = 19, .MaxDropDownItems = 16}
+    End Function
+
+    <Test>
+    Public Sub SmartFileNameShowsTheNameWhenClosed()
+        Dim Files As SmartFileName = DesignedFileName()
+        Files.Bounds = New Rectangle(10, 10, 240, 21)
+        Host.Controls.Add(Files)
+        Files.Items.Add("/a/much/longer/path/name.txt")
+        Files.SelectedIndex = 0
+        Pump(200)
+        Dim Shot As Bitmap = Screenshot(Files)
+        Dim NameEnds As Integer = TextRenderer.MeasureText("name.txt", Files.Font).Width + 8
+        Dim Text As IEnumerable(Of Point) = From x In Enumerable.Range(0, Files.Width - 20), y In Enumerable.Range(3, Files.Height - 6)
+                                            Where Shot.GetPixel(x, y).GetBrightness < 0.5 Select New Point(x, y)
+        Assert.IsNotEmpty(Text)
+        Assert.Less(Text.Max(Function(p) p.X), NameEnds, "the name, not the whole path")
+    End Sub
+
+    <Test>
+    Public Sub ShortDropDownListsShowEveryRow()
+        Dim Four As New DataTable
+        Four.Columns.Add("Name")
+        For Each Name As String In {"a", "b", "c", "d"}
+            Four.Rows.Add(Name)
+        Next
+        Dim Smart As New SmartComboBox
+        Host.Controls.Add(Smart)
+        Smart.Setup(New SmartComboBoxStructure(Four))
+        Dim Files As SmartFileName = DesignedFileName()
+        Files.Items.AddRange({"/a", "/b", "/c", "/d"})
+        Dim Plain As New IXRORIOComboBox With {.FocusColor = Color.White, .ItemHeight = 15, .ListRowHeight = 19}
+        Plain.Items.AddRange({"a", "b", "c", "d"})
+        Plain.Setup()
+        For Each Combo As ComboBox In {Smart, Files, Plain}
+            Host.Controls.Add(Combo)
+            Combo.Bounds = New Rectangle(10, 10, 150, 21)
+            Combo.BringToFront()
+            Combo.DroppedDown = True
+            Pump(200)
+            ClickAt(Combo.PointToScreen(New Point(20, Combo.Height + 3 * 19 + 10)))
+            Assert.AreEqual(3, Combo.SelectedIndex, Combo.GetType.Name & ": the fourth row is there to click")
+        Next
     End Sub
 
 End Class

@@ -53,6 +53,23 @@ Public Class SmartBoxTests
     End Sub
 
     <Test>
+    Public Sub ButtonToolTipUnderTheMessageLoop()
+        Dim Box As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.StringBox, 30))
+        MoveTo(Point.Empty)
+        Dim Ticks As Integer = 0
+        Dim Ticker As New Timer With {.Interval = 300}
+        AddHandler Ticker.Tick, Sub()
+                                    Ticks += 1
+                                    If Ticks = 1 Then MoveTo(Box.Controls("Button").PointToScreen(New Point(5, 5)))
+                                    If Ticks = 6 Then Host.Close()
+                                End Sub
+        Ticker.Start()
+        Application.Run(Host)
+        Ticker.Dispose()
+        Assert.AreEqual(6, Ticks, "the pointer rested on the button and the program ran on")
+    End Sub
+
+    <Test>
     Public Sub NumberBoxFormatting()
         Dim Struct As New SmartBoxStructure(Enums.SmartBoxInputType.NumberBox, 6)
         Struct.DecimalPlaces = 2

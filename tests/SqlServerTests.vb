@@ -78,6 +78,7 @@ Public Class SqlServerTests
         Sql.ExecuteCmd("CREATE TABLE [Odd Name] (Id INTEGER PRIMARY KEY AUTOINCREMENT, Label VARCHAR(20), Note TEXT)")
         Sql.ExecuteCmd("INSERT INTO [Odd Name] (Label) VALUES ('x'); INSERT INTO [Odd Name] (Label) VALUES ('it''s')")
         Assert.AreEqual("2", Sql.GetLastIdentity)
+        Assert.AreEqual(-1, Sql.ExecuteCmd("CREATE INDEX LabelIndex ON [Odd Name] (Label)"), "no rows change")
         Assert.IsTrue(Sql.TableExists("Odd Name"))
         Assert.IsFalse(Sql.TableExists("Missing"))
         Assert.IsTrue(Sql.ColumnExists("Odd Name", "Label"))

@@ -12,14 +12,25 @@ Public Module UserInput
         Loop
     End Sub
 
+    Public Sub MoveTo(ByVal target As Point)
+        Dim Screen As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
+        Frm.MouseMove((target.X * 65536 + Screen.Width - 1) \ Screen.Width, (target.Y * 65536 + Screen.Height - 1) \ Screen.Height)
+    End Sub
+
     ''' <summary>
     ''' Moves the pointer to a screen point and clicks the left button.
     ''' </summary>
     Public Sub ClickAt(ByVal target As Point)
-        Dim Screen As Rectangle = Windows.Forms.Screen.PrimaryScreen.Bounds
-        Frm.MouseMove((target.X * 65536 + Screen.Width - 1) \ Screen.Width, (target.Y * 65536 + Screen.Height - 1) \ Screen.Height)
+        MoveTo(target)
         Frm.MouseClick()
         Pump(300)
+    End Sub
+
+    ''' <summary>
+    ''' Gives a form's window the X input focus and then runs the xdotool keyboard command given.
+    ''' </summary>
+    Public Sub Typing(ByVal form As Form, ByVal command As String)
+        Process.Start("xdotool", "windowfocus --sync " & form.Handle.ToString & " " & command).WaitForExit()
     End Sub
 
 End Module

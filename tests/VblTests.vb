@@ -58,6 +58,7 @@ Public Class VblTests
         Dim UK As DataRow = Countries.Select("Code = 'GB'")(0)
         Assert.AreEqual("United Kingdom", UK("Name"))
         Assert.AreEqual("GBR", UK("3DigitCode"))
+        Assert.IsTrue(Countries.Select.All(Function(r) r("Code").ToString = r("Code").ToString.ToUpperInvariant), "ISO codes are capitals")
         Dim Currencies As DataTable = Vbl.FillTable(Enums.FillWith.CurrencyCodes)
         Assert.AreEqual(New String() {"Code", "Currency"}, Currencies.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray)
         Assert.AreEqual("UAE Dirham", Currencies.Select("Code = 'AED'")(0)("Currency"))
@@ -110,6 +111,8 @@ Public Class VblTests
         Assert.Throws(Of Exception)(Sub() Vbl.ShellAndWait("/no/such/program"))
         Assert.AreEqual(Net.Sockets.AddressFamily.InterNetwork, Net.IPAddress.Parse(Vbl.GetLocalIPV4).AddressFamily)
         Assert.IsFalse(Vbl.IsRunningInIDE)
+        Dim Wow64 As Integer = -1
+        Assert.IsTrue(Api32.IsWow64Process(Api32.GetCurrentProcess, Wow64), "kernel32 calls reach their stand-in")
         Assert.AreEqual(IntPtr.Size = 4 AndAlso Environment.Is64BitOperatingSystem, Vbl.Is64BitSystem)
         Environment.SetEnvironmentVariable("ProgramFiles(x86)", "/opt/x86")
         Assert.AreEqual(If(IntPtr.Size = 8, "/opt/x86", Environment.GetEnvironmentVariable("ProgramFiles")), Vbl.ProgramFilesx86)

@@ -42,15 +42,29 @@ Public Module Common
     Public Const TXTDoesNotExist As String = "Does Not Exist"
 
     ''' <summary>
+    ''' True under Mono, whose WinForms the controls meet where it differs from Windows'.
+    ''' </summary>
+    Friend ReadOnly OnMono As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
+    ''' <summary>
     ''' Mono's DataGridViewTextBoxCell.InitializeEditingControl puts its own TextBox in place of the
     ''' cell's EditType control, so under Mono the grid cells skip that base step and hand the grid
     ''' to their control here instead. Returns False elsewhere.
     ''' </summary>
     Friend Function MonoEditingControl(ByVal grid As DataGridView) As Boolean
-        If Type.GetType("Mono.Runtime") Is Nothing Then Return False
+        If Not OnMono Then Return False
         CType(grid.EditingControl, IDataGridViewEditingControl).EditingControlDataGridView = grid
         Return True
     End Function
+
+    ''' <summary>
+    ''' Mono sizes a drop-down list of no more rows than MaxDropDownItems as ItemHeight times the
+    ''' rows, not by the rows' measured heights, and sizes nothing else by ItemHeight; so under Mono
+    ''' an owner-drawn list's ItemHeight is its row height.
+    ''' </summary>
+    Friend Sub MonoListRowHeight(ByVal combo As ComboBox, ByVal rowHeight As Integer)
+        If OnMono AndAlso rowHeight > 0 Then combo.ItemHeight = rowHeight
+    End Sub
 
     ''' <summary>
     ''' Formats as SmartBox does: value right aligned in length characters with decimals places,

@@ -78,6 +78,8 @@ Friend Class DGVSmartPickerEditingControl
     End Function
 
     Public Sub PrepareEditingControlForEdit(ByVal selectAll As Boolean) Implements IDataGridViewEditingControl.PrepareEditingControlForEdit
+        ' Mono's grid focuses only its own TextBox editor.
+        If Common.OnMono Then Focus()
     End Sub
 
     Public ReadOnly Property RepositionEditingControlOnValueChange() As Boolean Implements IDataGridViewEditingControl.RepositionEditingControlOnValueChange
@@ -253,6 +255,7 @@ Friend Class DGVSmartBoxEditingControl
 
     Public Sub PrepareEditingControlForEdit(ByVal selectAll As Boolean) Implements IDataGridViewEditingControl.PrepareEditingControlForEdit
         If selectAll Then TextBox.SelectAll()
+        If Common.OnMono Then TextBox.Focus()
     End Sub
 
     Public ReadOnly Property RepositionEditingControlOnValueChange() As Boolean Implements IDataGridViewEditingControl.RepositionEditingControlOnValueChange

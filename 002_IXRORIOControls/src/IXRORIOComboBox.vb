@@ -189,6 +189,7 @@ Imports System.Windows.Forms.Design
     End Sub
 
     Protected Overrides Sub OnSelectedIndexChanged(ByVal e As EventArgs)
+        MyBase.OnSelectedIndexChanged(e)
         Select Case m_SpecialFill
             Case SpecialFill.WebColors, SpecialFill.AllColors
                 Select Case Me.Text
@@ -466,6 +467,7 @@ Imports System.Windows.Forms.Design
     ''' of 19 give 306.
     ''' </summary>
     Private Sub SetDropDownHeight()
+        Common.MonoListRowHeight(Me, m_ListRowHeight)
         If Items.Count = 0 Then
             MyBase.DropDownHeight = 1 * m_ListRowHeight + 2
         Else

@@ -851,6 +851,8 @@ Imports System.Text.RegularExpressions
             ButtonToolTip.ShowAlways = True
             ButtonToolTip.ReshowDelay = 0
             ButtonToolTip.AutomaticDelay = 0
+            ' Mono times a shown tip with AutoPopDelay, and a timer takes no interval of 0.
+            If Common.OnMono Then ButtonToolTip.AutoPopDelay = 5000
             Select Case BoxType
                 Case Enums.SmartBoxInputType.StringBox
                     Button.Image = ButtonImageList.Images(CurrentCasing)

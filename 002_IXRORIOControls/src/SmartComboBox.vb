@@ -396,6 +396,10 @@ Public Class SmartComboBox
 				Me.Setup(Vbl.FillTable(Enums.FillWith.SQLAuthentication), Nothing)
 			Case Enums.FillWith.SQLServerNames
 				Me.Setup(Vbl.FillTable(Enums.FillWith.SQLServerNames), Nothing)
+			Case Enums.FillWith.Countries
+				Me.Setup(Vbl.FillTable(Enums.FillWith.Countries), Nothing)
+			Case Enums.FillWith.CurrencyCodes
+				Me.Setup(Vbl.FillTable(Enums.FillWith.CurrencyCodes), Nothing)
 			Case Enums.FillWith.Normal
 				'do nothing
 		End Select
@@ -490,6 +494,7 @@ Public Class SmartComboBox
 	End Sub
 
 	Private Sub SetDropDownHeight()
+		Common.MonoListRowHeight(Me, Me.m_ListRowHeight)
 		If Me.Items.Count = 0 Then
 			' Height is rows times ListRowHeight plus 2. Example: 16 rows of 19 gives 306. An
 			' empty list gives one row, 21.
@@ -736,7 +741,8 @@ Public Class SmartFileName
 			End If
 
 			'multiline
-			If r.Y = 3 Then
+			' Windows draws the edit area at y=3; Mono marks it ComboBoxEdit.
+			If r.Y = 3 OrElse (e.State And DrawItemState.ComboBoxEdit) <> 0 Then
 				s = System.IO.Path.GetFileName(s)
 			End If
 			TextRenderer.DrawText(e.Graphics, s, Me.Font, r, fColor, Me.TA)
@@ -750,6 +756,7 @@ Public Class SmartFileName
 	End Sub
 
 	Private Sub SetDropDownHeight()
+		Common.MonoListRowHeight(Me, Me.m_ListRowHeight)
 		If Me.Items.Count = 0 Then
 			Me.DropDownHeight = (1 * Me.m_ListRowHeight) + 2
 		Else

@@ -75,6 +75,9 @@ Public Class SmartGrid : Inherits DataGridView
     ' Disabled during the build so OnCellEnter starts no edits while columns and rows change the
     ' current cell.
     Enabled = False   'Turn Off So We Don't Get The Data Error Handler
+    ' Mono makes a form's BindingContext when a control first asks for it, which a combo editor
+    ' does as it binds, and then rebinds the grid: the edit ends and the current cell moves.
+    If Common.OnMono Then BindingContext = New BindingContext
     AllowUserToAddRows = False
     AllowUserToAddRows = False
     AllowUserToDeleteRows = False

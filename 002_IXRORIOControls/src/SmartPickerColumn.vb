@@ -44,6 +44,14 @@ Public Class DGVSmartPickerCell : Inherits DataGridViewTextBoxCell
     richText.Display(Value)
   End Sub
 
+  ''' <summary>
+  ''' An unchecked picker gives DBNull, which commits as it is.
+  ''' </summary>
+  Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+    If IsDBNull(formattedValue) Then Return DBNull.Value
+    Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+  End Function
+
   Public Overrides ReadOnly Property EditType() As Type
     Get
       ' Return the type of the editing contol that DGVSmartPickerCell uses.

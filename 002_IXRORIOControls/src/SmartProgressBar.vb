@@ -107,6 +107,8 @@ Public Class SmartProgressBar
                 ' Example: Maximum 200 and Value 50 gives 50 * 0.5 = 25%. Convert.ToInt32 rounds
                 ' halves to even, so 12.5 shows as 12.
                 m_Percentage = Convert.ToInt32(MyBase.Value * m_Factor)
+                ' Mono paints in the base setter above, before the new percentage is known.
+                Invalidate()
 
             End If
         End Set

@@ -1006,7 +1006,7 @@ Public Class Vbl
     Private Shared Function GetCountries() As ArrayList
         Dim ar As New ArrayList(247) From {",,", "AF,Afghanistan,AFG", "AL,Albania,ALB", "DZ,Algeria,DZA", _
                 "AS,American Samoa,ASM", "AD,Andorra,AND", "AO,Angola,AGO", "AI,Anguilla,AIA", _
-                "AQ,Antarctica,ATA", "AG,Antigua And Barbuda,ATG", "Ar,Argentina,ARG", _
+                "AQ,Antarctica,ATA", "AG,Antigua And Barbuda,ATG", "AR,Argentina,ARG", _
                 "AM,Armenia,ARM", "AW,Aruba,ABW", "AU,Australia,AUS", "AT,Austria,AUT", _
                 "AX,Aland Islands,ALA", "AZ,Azerbaijan,AZE", "BS,Bahamas,BHS", "BH,Bahrain,BHR", _
                 "BD,Bangladesh,BGD", "BB,Barbados,BRB", "BY,Belarus,BLR", "BE,Belgium,BEL", _
@@ -1032,10 +1032,10 @@ Public Class Vbl
                 "JO,Jordan,JOR", "KZ,Kazakhstan,KAZ", "KE,Kenya,KEN", "KI,Kiribati,KIR", "KW,Kuwait,KWT", "KG,Kyrgyzstan,KGZ", _
                 "LA,Laos,LAO", "LV,Latvia,LVA", "LB,Lebanon,LBN", "LS,Lesotho,LSO", "LR,Liberia,LBR", "LY,Libya,LBY", "LI,Liechtenstein,LIE", "LT,Lithuania,LTU", _
                 "LU,Luxembourg,LUX", "MO,Macau SAR China,MAC", "MK,Macedonia,MKD", "MG,Madagascar,MDG", _
-                "MW,Malawi,MWI", "My,Malaysia,MYS", "MV,Maldives,MDV", "ML,Mali,MLI", "MT,Malta,MLT", _
+                "MW,Malawi,MWI", "MY,Malaysia,MYS", "MV,Maldives,MDV", "ML,Mali,MLI", "MT,Malta,MLT", _
                 "MH,Marshall Islands,MHL", "MQ,Martinique,MTQ", "MR,Mauritania,MRT", "MU,Mauritius,MUS", _
                 "YT,Mayotte,MYT", "MX,Mexico,MEX", "FM,Micronesia,FSM", "MD,Moldova,MDA", "MC,Monaco,MCO", _
-                "MN,Mongolia,MNG", "Me,Montenegro,MNE", "MS,Montserrat,MSR", "MA,Morocco,MAR", "MZ,Mozambique,MOZ", _
+                "MN,Mongolia,MNG", "ME,Montenegro,MNE", "MS,Montserrat,MSR", "MA,Morocco,MAR", "MZ,Mozambique,MOZ", _
                 "MM,Myanmar [Burma],MMR", "NA,Namibia,NAM", "NR,Nauru,NRU", "NP,Nepal,NPL", "NL,Netherlands,NLD", _
                 "AN,Netherlands Antilles,ANT", "NC,New Caledonia,NCL", "NZ,New Zealand,NZL", "NI,Nicaragua,NIC", "NE,Niger,NER", _
                 "NG,Nigeria,NGA", "NU,Niue,NIU", "NF,Norfolk Island,NFK", "KP,North Korea,PRK", "MP,Northern Mariana Islands,MNP", _

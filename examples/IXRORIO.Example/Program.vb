@@ -113,7 +113,9 @@ Public Class ExampleForm
         Colours.SelectedIndex = Colours.Find("CornflowerBlue")
         AddLabelled(Box, "IXRORIOComboBox", Colours, 80)
 
-        Dim Files As New SmartFileName With {.Width = 160, .FocusColor = Color.White, .ListRowHeight = 19}
+        ' Set up as a form's designer sets a SmartFileName.
+        Dim Files As New SmartFileName With {.DropDownStyle = ComboBoxStyle.DropDownList, .DrawMode = DrawMode.OwnerDrawVariable, .ItemHeight = 15,
+                                             .ListRowHeight = 19, .MaxDropDownItems = 16, .Width = 160, .FocusColor = Color.White}
         Files.Items.AddRange(New Object() {"/etc/hostname", "/etc/hosts", "/usr/share/common-licenses/GPL-3"})
         Files.SelectedIndex = 1
         AddLabelled(Box, "SmartFileName", Files, 110)

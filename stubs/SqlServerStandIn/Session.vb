@@ -480,7 +480,8 @@ Friend Class Session
             Using Reader As SqliteDataReader = Cmd.ExecuteReader
                 If Reader.FieldCount = 0 Then
                     Reader.Close()
-                    Return Reader.RecordsAffected
+                    ' SQLite keeps the last INSERT, UPDATE or DELETE's count; other statements change no rows.
+                    Return If(Regex.IsMatch(Sql, "^\s*(INSERT|UPDATE|DELETE|REPLACE)\b", RegexOptions.IgnoreCase), Reader.RecordsAffected, -1)
                 End If
                 Dim Rows As New List(Of Object())
                 While Reader.Read

@@ -61,6 +61,20 @@ static int known(char names[][256], int count, const char *name)
     return 0;
 }
 
+/* A hosts line is this host's when any of its names, or the part of one before its first dot, is
+ * the host name. */
+static int names_host(const char *line, const char *host)
+{
+    char copy[512], *word;
+    size_t length = strlen(host);
+    strcpy(copy, line);
+    strtok(copy, " \t\r\n");
+    while ((word = strtok(NULL, " \t\r\n")) && word[0] != '#')
+        if (strncmp(word, host, length) == 0 && (word[length] == 0 || word[length] == '.'))
+            return 1;
+    return 0;
+}
+
 int32_t NetServerEnum(const uint16_t *server, int32_t level, void **buffer, int32_t prefmaxlen,
                       int32_t *read, int32_t *total, int32_t type, const uint16_t *domain,
                       int32_t *resume)
@@ -75,7 +89,8 @@ int32_t NetServerEnum(const uint16_t *server, int32_t level, void **buffer, int3
     FILE *hosts = fopen("/etc/hosts", "r");
     while (hosts && count < MAX_SERVERS && fgets(line, sizeof line, hosts)) {
         if (sscanf(line, "%255s %255s", addr, name) == 2 && addr[0] != '#' &&
-            strncmp(addr, "127.", 4) != 0 && strcmp(addr, "::1") != 0 && !known(names, count, name))
+            strncmp(addr, "127.", 4) != 0 && strcmp(addr, "::1") != 0 && !known(names, count, name) &&
+            !names_host(line, names[0]))
             strcpy(names[count++], name);
     }
     if (hosts)
