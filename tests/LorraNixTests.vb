@@ -3,19 +3,7 @@ Imports Itp.WinForms.ListControls
 
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class LorraNixTests
-
-    Private Host As Form
-
-    <SetUp>
-    Public Sub OpenHost()
-        Host = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(600, 400)}
-        Host.Show()
-    End Sub
-
-    <TearDown>
-    Public Sub CloseHost()
-        Host.Dispose()
-    End Sub
+    Inherits HostedTests
 
     Private Function Add(Of T As Control)(ByVal combo As T) As T
         combo.SetBounds(10, 10, 240, 21)

@@ -1,18 +1,6 @@
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class MoreControlsTests
-
-    Private Host As Form
-
-    <SetUp>
-    Public Sub OpenHost()
-        Host = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(600, 400)}
-        Host.Show()
-    End Sub
-
-    <TearDown>
-    Public Sub CloseHost()
-        Host.Dispose()
-    End Sub
+    Inherits HostedTests
 
     <Test>
     Public Sub SmartComboBoxColourPrinterAndKeyFills()

@@ -34,3 +34,24 @@ Public Module UserInput
     End Sub
 
 End Module
+
+''' <summary>
+''' Test helper: each test of a fixture that inherits this gets a shown form at the screen's top
+''' left.
+''' </summary>
+Public MustInherit Class HostedTests
+
+    Protected Host As Form
+
+    <SetUp>
+    Public Sub OpenHost()
+        Host = New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(600, 400)}
+        Host.Show()
+    End Sub
+
+    <TearDown>
+    Public Sub CloseHost()
+        Host.Dispose()
+    End Sub
+
+End Class
