@@ -171,4 +171,37 @@ Public Class ControlsTests
         Assert.AreEqual(New Object() {"zed", "Charlie", "C", True, Nothing}, Values, "typed name, picked person and its code, date checked by its space key, and a cell never edited")
     End Sub
 
+    <Test>
+    Public Sub SmartPickerTickedFromTheKeyboardShowsItsDate()
+        Dim Form As New Form With {.StartPosition = FormStartPosition.Manual, .Location = New Point(0, 0), .Size = New Size(700, 300)}
+        Dim First As New TextBox
+        Dim Picker As New SmartPicker With {.Top = 30}
+        Dim Grid As New SmartGrid With {.Top = 60, .Size = New Size(650, 150)}
+        Form.Controls.AddRange({First, Picker, Grid})
+        Picker.Setup(New SmartPickerStructure(Enums.SmartPickerInputType.ddMMMyyyy, True))
+        Picker.Display(DBNull.Value)
+        Grid.Setup(GridColumns, 2, False, Enums.DGVSpecial.None)
+        Dim Ticked As Object() = Nothing
+        Dim Steps As New Queue(Of Action)({
+            Sub() ClickAt(First.PointToScreen(New Point(5, 5))),
+            Sub() Typing(Form, "key Tab"),
+            Sub() Typing(Form, "key space"),
+            Sub() Ticked = {Picker.Checked, Picker.Width},
+            Sub() ClickAt(Grid.PointToScreen(Grid.GetCellDisplayRectangle(2, 1, False).Location + New Size(10, 10))),
+            Sub() Typing(Form, "key space"),
+            Sub() ClickAt(Grid.EditingControl.PointToScreen(New Point(22, 10))),
+            Sub() Typing(Form, "key Up"),
+            Sub() Grid.CurrentCell = Grid(0, 0),
+            Sub() Form.Close()})
+        Dim Committed As Object = Nothing
+        AddHandler Form.FormClosing, Sub() Committed = Grid(2, 1).Value
+        Dim Ticker As New Timer With {.Interval = 500}
+        AddHandler Ticker.Tick, Sub() Steps.Dequeue()()
+        AddHandler Form.Shown, Sub() Ticker.Start()
+        Application.Run(Form)
+        Ticker.Dispose()
+        Assert.AreEqual(New Object() {True, 89 + 15}, Ticked, "checked width after Tab and Space")
+        Assert.AreEqual(Date.Today.AddDays(1), Committed, "a grid cell ticked by Space, its day clicked and raised by Up")
+    End Sub
+
 End Class

@@ -170,6 +170,12 @@ DescriptionAttribute("The Background Color When The Box Has The Focus")> _
         Me.Invalidate()
     End Sub
 
+    Protected Overrides Sub OnKeyPress(ByVal e As KeyPressEventArgs)
+        MyBase.OnKeyPress(e)
+        ' Mono's picker ticks its checkbox on Space without raising ValueChanged.
+        If Common.OnMono AndAlso e.KeyChar = " "c Then SetPickerWidth()
+    End Sub
+
     Private Sub SetPickerWidth()
         ' An unchecked picker shrinks to just the checkbox, or to 23 px without one.
         If Me.Checked = False Then
