@@ -103,6 +103,9 @@ Public Class ControlsTests
         Assert.AreEqual(DataGridViewContentAlignment.MiddleCenter, Grid.Columns("Date").DefaultCellStyle.Alignment)
         Assert.AreEqual("Run", CType(Grid.Columns("Go"), DGVDisableButtonColumn).Text)
         Assert.IsTrue(Grid.Enabled)
+        Grid.Setup(Nothing, 0, False, Enums.DGVSpecial.None)
+        Assert.IsTrue(Grid.Enabled, "styling alone leaves the grid enabled")
+        Assert.AreEqual(7, Grid.Columns.Count)
     End Sub
 
     <Test>
@@ -132,9 +135,11 @@ Public Class ControlsTests
         Assert.IsTrue(Grid.EndEdit())
         Assert.AreEqual(DBNull.Value, Grid(2, 1).Value, "an unchecked date")
 
+        Grid(5, 1).Value = DBNull.Value
         Grid.CurrentCell = Grid(5, 1)
         Grid.BeginEdit(True)
         Dim Combo As SmartComboBox = CType(Grid.EditingControl, SmartComboBox)
+        Assert.AreEqual("", Combo.Text, "a null cell")
         Combo.SelectedIndex = 2
         Assert.IsTrue(Grid.EndEdit())
         Assert.AreEqual("Alpha", Grid(5, 1).Value)

@@ -64,8 +64,8 @@ Public Class FrmTests
             Assert.AreEqual("Busy, Please Wait...", Mode.Text)
             Assert.IsFalse(Strip.Enabled)
             Frm.EnableControls(Strip, Buttons, Mode, True)
-            Assert.IsTrue(Buttons(0).Enabled)
-            Assert.IsFalse(Buttons(1).Enabled, "Cancel stays disabled for Restricted users")
+            Assert.IsFalse(Buttons(0).Enabled, "Ok stays disabled for Restricted users")
+            Assert.IsTrue(Buttons(1).Enabled, "Cancel")
         Finally
             Common.USERLEVEL = Enums.SecurityLevel.Supervisor
         End Try

@@ -103,7 +103,7 @@ Public Class LorraNixTests
     <Test>
     Public Sub SearchFindsTheNextMatchAndRestarts()
         Dim Combo As ItComboBox = Add(New ItComboBox)
-        ItComboFillers.FillUserOptions(Combo, "Alpha~Beta~Gamma~Alphabet")
+        ItComboFillers.FillUserOptions(Combo, "Alpha~Beta~Gamma (old)~Alphabet")
         Combo.Sort(0, True, True)
         Dim Box As New SmartBox With {.Text = "alp"}
         Assert.IsTrue(ItComboFillers.Search(Host, Combo, Box))
@@ -120,6 +120,9 @@ Public Class LorraNixTests
             Assert.IsFalse(ItComboFillers.Search(Host, Combo, Box))
             Assert.AreEqual(1, Closer.Texts.Count)
         End Using
+        Box.Text = "(old"
+        Assert.IsTrue(ItComboFillers.Search(Host, Combo, Box), "text that is no pattern")
+        Assert.AreEqual("Gamma (old)", Combo.Text)
     End Sub
 
     <Test>

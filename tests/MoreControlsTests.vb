@@ -22,11 +22,18 @@ Public Class MoreControlsTests
 
         Dim Methods As New KeyedComboBox With {.Width = 150}
         Host.Controls.Add(Methods)
+        Assert.IsTrue(Methods.Down(Keys.Escape), "Escape with no rows yet")
         Methods.Setup(New SmartComboBoxStructure(Enums.FillWith.SMTPDeliveryMethod))
+        Dim Heard As New List(Of Object)
+        AddHandler Methods.KeyDown, Sub(s, e) Heard.Add(e.KeyCode)
+        AddHandler Methods.KeyPress, Sub(s, e) Heard.Add(e.KeyChar)
         Assert.IsTrue(Methods.Press("p"c), "a key is matched, not typed")
         Assert.AreEqual("PickupDirectoryFromIIS", Methods.Text)
         Methods.Press("s"c)
         Assert.AreEqual("SpecifiedPickupDirectory", Methods.Text)
+        Methods.Down(Keys.Delete)
+        Assert.AreEqual("Network", Methods.Text)
+        Assert.AreEqual(New Object() {"p"c, "s"c, Keys.Delete}, Heard, "the form's handlers hear each key")
         Methods.AllowInput = True
         Assert.IsFalse(Methods.Press("n"c))
 
@@ -48,6 +55,21 @@ Public Class MoreControlsTests
             OnKeyPress(e)
             Return e.Handled
         End Function
+        Public Function Down(ByVal key As Keys) As Boolean
+            Dim e As New KeyEventArgs(key)
+            OnKeyDown(e)
+            Return e.Handled
+        End Function
+    End Class
+
+    Private Class KeyedIXRORIOComboBox
+        Inherits IXRORIOComboBox
+        Public Sub Press(ByVal key As Char)
+            OnKeyPress(New KeyPressEventArgs(key))
+        End Sub
+        Public Sub Down(ByVal key As Keys)
+            OnKeyDown(New KeyEventArgs(key))
+        End Sub
     End Class
 
     <Test>
@@ -64,8 +86,9 @@ Public Class MoreControlsTests
 
     <Test>
     Public Sub IXRORIOComboBoxColoursAndColumns()
-        Dim Combo As New IXRORIOComboBox With {.Width = 100, .FocusColor = Color.White}
+        Dim Combo As New KeyedIXRORIOComboBox With {.Width = 100, .FocusColor = Color.White}
         Host.Controls.Add(Combo)
+        Assert.DoesNotThrow(Sub() Combo.Down(Keys.Escape), "Escape with no items yet")
         Combo.SetupSpecial(IXRORIOComboBox.SpecialFill.AllColors)
         Dim All As Integer = Combo.Items.Count
         Combo.SetupSpecial(IXRORIOComboBox.SpecialFill.WebColors)
@@ -79,6 +102,13 @@ Public Class MoreControlsTests
         Combo.SelectedIndex = Combo.Find("Red")
         Combo.SelectedIndex = Combo.Find("Navy")
         Assert.AreEqual(2, Changes, "a program's handler hears each selection")
+        Dim Heard As New List(Of Object)
+        AddHandler Combo.KeyDown, Sub(s, e) Heard.Add(e.KeyCode)
+        AddHandler Combo.KeyPress, Sub(s, e) Heard.Add(e.KeyChar)
+        Combo.Press("r"c)
+        Combo.Down(Keys.Escape)
+        Assert.AreEqual(0, Combo.SelectedIndex)
+        Assert.AreEqual(New Object() {"r"c, Keys.Escape}, Heard, "a program's handlers hear each key")
 
         Dim dt As New DataTable
         dt.Columns.Add("Code")
@@ -129,6 +159,12 @@ Public Class MoreControlsTests
         List.FillEx(ByName)
         Assert.AreEqual("x", List.Items(0).Text)
         Assert.AreEqual("5.00", List.GetValue(0, 1), "Price found by name; Qty, missing, adds no cell")
+
+        Dim Undated As New DataTable
+        Undated.Columns.Add("When", GetType(Date))
+        Undated.Rows.Add(DBNull.Value)
+        List.Fill(Undated)
+        Assert.AreEqual("", List.Items(0).Text, "a null date in the first column")
     End Sub
 
     <Test>
@@ -198,6 +234,10 @@ Public Class MoreControlsTests
         Dim Shown As Integer() = Pixels(Screenshot(Bar))
         Bar.Refresh()
         Assert.AreEqual(Pixels(Screenshot(Bar)), Shown, "the screen showed 25%, not the percentage before")
+        CType(Bar, ProgressBar).Width = 100
+        Bar.DrawToBitmap(Bmp, New Rectangle(0, 0, 100, 20))
+        Assert.AreEqual(Highlight, Bmp.GetPixel(20, 3).ToArgb)
+        Assert.AreNotEqual(Highlight, Bmp.GetPixel(40, 3).ToArgb, "a quarter of the bar at its new width")
     End Sub
 
     Private Function Screenshot(ByVal ctl As Control) As Bitmap

@@ -30,6 +30,8 @@ Public Class SageLine50Tests
         Assert.AreEqual(5, Sage.FillDataTable(dt, "SELECT ACCOUNT_REF, NAME FROM NOMINAL_LEDGER ORDER BY NAME", True))
         Assert.IsTrue(IsDBNull(dt.Rows(0)("ACCOUNT_REF")))
         Assert.AreEqual("Bank Current Account", dt.Rows(1)("NAME"))
+        dt.Constraints.Add(New UniqueConstraint(dt.Columns("NAME")))
+        Assert.Throws(Of ConstraintException)(Sub() dt.Rows.Add("9999", "Bank Current Account"), "the filled table keeps its constraints")
 
         dt.DefaultView.Sort = "ACCOUNT_REF"
         Dim Row As DataRow = Nothing

@@ -78,6 +78,8 @@ Public Class SmartBoxTests
         Assert.IsFalse(Box.Controls("Button").Visible)
         Box.Text = "12.346"
         Assert.AreEqual("012.35", Box.Text)
+        Box.Text = "-5"
+        Assert.AreEqual("-05.00", Box.Text, "the zeros go after the sign")
         Box.Text = "0"
         Assert.AreEqual("", Box.Text)
         Box.ShowZero = True
@@ -110,6 +112,11 @@ Public Class SmartBoxTests
         Box.Text = ""
         Assert.IsFalse(Leave(Box, Messages))
         Assert.AreEqual(Common.TXTValueRequired, Messages.Last)
+
+        Dim Unlimited As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.NumberBox, 0))
+        Unlimited.Text = "123456"
+        Assert.IsTrue(Leave(Unlimited, Messages), "MaxLength 0 sets no maximum")
+        Assert.AreEqual(4, Messages.Count)
 
         Dim Text As SmartBox = NewBox(New SmartBoxStructure(Enums.SmartBoxInputType.StringBox, 10))
         Text.MustMakeEntry = True
@@ -169,6 +176,10 @@ Public Class SmartBoxTests
             Application.DoEvents()
         Loop
         Assert.AreEqual(Folder, Box.Text)
+
+        Box.ReadOnly = True
+        Box.Width += 10
+        Assert.IsFalse(Box.Controls("Button").Enabled, "a read-only box cannot be browsed")
     End Sub
 
 End Class

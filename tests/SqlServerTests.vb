@@ -38,6 +38,7 @@ Public Class SqlServerTests
         Using Closer As New MsgBoxCloser
             Assert.IsFalse(Connect0("NoSuchDb").Open())
             StringAssert.Contains("NoSuchDb", Closer.Texts.Single)
+            StringAssert.DoesNotContain("secret", Closer.Texts.Single, "the password is not shown")
         End Using
     End Sub
 
@@ -59,6 +60,8 @@ Public Class SqlServerTests
         dt = New DataTable("Stock")
         Sql.FillDataTable(da, dt, "SELECT * FROM Stock ORDER BY Code")
         Assert.AreEqual(New Object() {"A1", "Apples", #1/2/2024#, 1.25D, 10}, dt.Rows(0).ItemArray)
+        dt.PrimaryKey = New DataColumn() {dt.Columns("Code")}
+        Assert.Throws(Of ConstraintException)(Sub() dt.Rows.Add("A1"), "the filled table keeps its constraints")
         Assert.AreEqual("", dt.Rows(1)("Name"), "Insert clears the nulls first")
         Assert.AreEqual(#3/4/2024 10:30:00 AM#, dt.Rows(1)("Added"))
 
@@ -110,7 +113,7 @@ Public Class SqlServerTests
 
     <Test>
     Public Sub CreateBackupAndRestoreADatabase()
-        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "ixrorio-" & Guid.NewGuid.ToString("N"))
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath, "ixrorio-o'neil-" & Guid.NewGuid.ToString("N"))
         IO.Directory.CreateDirectory(Folder)
         Dim Sql As New SqlServer(Enums.SQLAuthentication.SqlServer, Server, "Backup", "Shop", "sa", "secret", "Shop_log", "")
         Assert.IsTrue(Sql.Open(True))
@@ -141,6 +144,10 @@ Public Class SqlServerTests
 
         Sql.Close()
         Sql.Open(True)
+        Sql.DetachDb()
+        Assert.IsFalse(Sql.DbExists)
+        Sql.AttachDb()
+        Assert.IsTrue(Sql.DbExists)
         Sql.DeleteDb()
         Assert.IsFalse(Sql.DbExists)
         Assert.IsFalse(IO.File.Exists(IO.Path.Combine(Folder, "Shop.mdf")))

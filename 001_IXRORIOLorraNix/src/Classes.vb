@@ -699,6 +699,7 @@ Public Class ItColorCombo
       Me.CueText = Common.TXTSelectColor
 
       'Set Bitmap
+      If ColorBitmap IsNot Nothing Then ColorBitmap.Dispose()
       ColorBitmap = New Bitmap(Me.Height - 5, Me.Height - 5)
 
       'Set Sensible Defaults

@@ -47,7 +47,13 @@ Public Class ItComboFillers
       Next
 
       Dim m(0) As MatchInfo
-      Dim re As New System.Text.RegularExpressions.Regex(smbSearch.Text, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+      Dim re As System.Text.RegularExpressions.Regex
+      Try
+        re = New System.Text.RegularExpressions.Regex(smbSearch.Text, System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+      Catch ex As ArgumentException
+        ' Text that is not a valid pattern, such as an unbalanced bracket, is searched for as it stands.
+        re = New System.Text.RegularExpressions.Regex(System.Text.RegularExpressions.Regex.Escape(smbSearch.Text), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+      End Try
       Dim Found As Integer = -1
       Dim i As Integer = .SelectedIndex
       ' The first pass searches below the selected row. With nothing selected it starts at the top
@@ -230,7 +236,7 @@ Public Class ItComboFillers
       Dim dt As DataTable = SqlDataSourceEnumerator.Instance.GetDataSources()
       For Each row As DataRow In dt.Rows
         .Rows += 1
-        .Columns(0)(.Rows - 1) = row("ServerName").ToString() & "\" & row("InstanceName").ToString()
+        .Columns(0)(.Rows - 1) = row("ServerName").ToString() & If(row("InstanceName").ToString() = "", "", "\") & row("InstanceName").ToString()
 
       Next row
     End With

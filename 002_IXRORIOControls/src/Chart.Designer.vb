@@ -4,6 +4,8 @@ Partial Class Chart
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
+            DrawFont.Dispose()
+            GridLinePen.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

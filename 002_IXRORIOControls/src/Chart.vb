@@ -146,12 +146,14 @@ Imports System.ComponentModel.Design
                 Drawline(i, e.Graphics)
             Next i
         End If
+        MyBase.OnPaint(e)
     End Sub
 
     Private Sub DrawAxis(ByVal g As Graphics)
         Dim p As New Pen(Color.Black, 2)
         g.DrawLine(p, OriginX, OriginY, Me.Width - RightPadding, OriginY)
         g.DrawLine(p, OriginX + 1.0F, CSng(OriginY), OriginX + 1.0F, 10.0F)
+        p.Dispose()
     End Sub
 
     Private Sub DrawLabels(ByVal g As Graphics)
@@ -166,6 +168,7 @@ Imports System.ComponentModel.Design
 
             Dim sb As New SolidBrush(Items(i).Color)
             g.FillRectangle(sb, X1, Y1, 16, 16)
+            sb.Dispose()
 
             TextRenderer.DrawText(g, Items(i).Label, DrawFont, New Point(CInt(X1 + 18), CInt(Y1 + 1)), Color.Black)
 
@@ -260,7 +263,7 @@ Imports System.ComponentModel.Design
             'Draw the Maximum value visible in the line
             If Not maxDrawn AndAlso ci(i) = ci.MaxValue Then
                 Dim valuePt As New Point(CInt(X1 + 3), CInt(Y1 - 4))
-                If X1 + 35 > HorizontalAxisLength Then valuePt.X -= 35
+                If X1 + 35 > OriginX + HorizontalAxisLength Then valuePt.X -= 35
                 TextRenderer.DrawText(g, ci.MaxValue.ToString, DrawFont, valuePt, ci.Color)
                 maxDrawn = True
             End If
@@ -272,6 +275,7 @@ Imports System.ComponentModel.Design
             Case Enums.ChartStyle.Curve
                 g.DrawCurve(p, points)
         End Select
+        p.Dispose()
 
         If DrawPlotPoints Then
             For i = 0 To points.Length - 1
@@ -340,13 +344,14 @@ Public Class ChartItem
     End Property
 
     ''' <summary>
-    ''' The values are copied before sorting, so the stored order is kept. The sort reorders the
-    ''' caller's array in place. An empty array throws on the maximum lookup.
+    ''' The values are copied before sorting, so the stored order is kept, and the sort works on a
+    ''' copy of the caller's array. An empty array throws on the maximum lookup.
     ''' </summary>
     Sub SaveValues(ByVal arr() As Integer)
         ReDim m_Values(arr.Length)
         Array.Copy(arr, m_Values, arr.Length)
         m_Elements = arr.Length
+        arr = CType(arr.Clone, Integer())
         Array.Sort(arr)
         m_MaxValue = arr(arr.Length - 1)
     End Sub

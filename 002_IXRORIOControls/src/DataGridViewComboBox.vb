@@ -20,7 +20,7 @@ Public Class DGVSmartComboBoxColumn
         End Get
         Set(ByVal value As DataGridViewCell)
             'Ensure That The Cell Used For The Template Is A DGVSmartComboBoxCell
-            If (value IsNot Nothing) AndAlso Not value.GetType().IsAssignableFrom(GetType(DGVSmartComboBoxCell)) Then
+            If (value IsNot Nothing) AndAlso Not GetType(DGVSmartComboBoxCell).IsAssignableFrom(value.GetType()) Then
                 Throw New InvalidCastException("Must be a DGVSmartComboBoxCell")
             End If
             ' Nothing passes the check and goes to the base unchanged.
@@ -51,8 +51,8 @@ Public Class DGVSmartComboBoxCell
                 ' by the user is picked up on the next edit.
                 ControlStruct.ControlWidth = .Columns(.CurrentCellAddress.X).Width
                 Ctl.Setup(ControlStruct)
-                ' An empty cell starts with DefaultNewRowValue, which is an empty string.
-                If (Value Is Nothing) Then
+                ' An empty or null cell starts with DefaultNewRowValue, which is an empty string.
+                If (Value Is Nothing) OrElse IsDBNull(Value) Then
                     Ctl.Text = CStr(DefaultNewRowValue)
                 Else
                     Ctl.Text = CStr(Value)

@@ -250,6 +250,7 @@ Public Module Enums
 		WTSOutgoingFrames
 		WTSClientInfo
 		WTSSessionInfo
+		WTSSessionInfoEx
 		WTSConfigInfo
 		WTSValidationInfo
 		WTSSessionAddressV4

@@ -13,8 +13,9 @@ Public Class Frm
 		Catch Ex As Exception
 			' The method name is prefixed so the caller can tell where the error came from.
 			Throw New Exception("Frm.ShowHelp()" & vbCr & vbCr & Ex.Message)
+		Finally
+			X.Dispose()
 		End Try
-		X.Dispose()
 	End Sub
 
 	' Toolstrip Setup
@@ -400,9 +401,9 @@ Public Class Frm
 
 		If btnEditOp IsNot Nothing Then
 			For I As Integer = 0 To btnEditOp.GetUpperBound(0)
-				' Restricted users keep Cost and Cancel disabled whatever the value of enable.
-				If Common.USERLEVEL = Enums.SecurityLevel.Restricted AndAlso (CType(btnEditOp(I).Name, Enums.EditButton) = Enums.EditButton.Cost OrElse CType(btnEditOp(I).Name, Enums.EditButton) = Enums.EditButton.Cancel) Then
-					' Disable Cost And Cancel Buttons For Restricted Users
+				' Restricted users keep Ok and Apply disabled whatever the value of enable.
+				If Common.USERLEVEL = Enums.SecurityLevel.Restricted AndAlso (CType(btnEditOp(I).Name, Enums.EditButton) = Enums.EditButton.Ok OrElse CType(btnEditOp(I).Name, Enums.EditButton) = Enums.EditButton.Apply) Then
+					' Disable Ok And Apply Buttons For Restricted Users
 					btnEditOp(I).Enabled = False
 				Else
 					btnEditOp(I).Enabled = enable

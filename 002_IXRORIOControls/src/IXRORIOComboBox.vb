@@ -210,15 +210,17 @@ Imports System.Windows.Forms.Design
 
     '-- process keys
     Protected Overrides Sub OnKeyDown(ByVal e As System.Windows.Forms.KeyEventArgs)
+        MyBase.OnKeyDown(e)
         Select Case e.KeyCode
-            ' Escape and Delete go back to the first item, index 0.
+            ' Escape and Delete go back to the first item, index 0, when there is one.
             Case Keys.Escape, Keys.Delete
-                SelectedIndex = 0
+                If Items.Count > 0 Then SelectedIndex = 0
                 e.Handled = True
         End Select
     End Sub
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
+        MyBase.OnKeyPress(e)
         ' Without AllowInput every typed character is swallowed and only moves the selection.
         If m_AllowInput = False Then 'default to keypress matching
             ' Case-insensitive prefix search that starts after the current item and wraps, so with
@@ -258,7 +260,9 @@ Imports System.Windows.Forms.Design
                     Dim rct2 As Rectangle = New Rectangle(rct.X + 2, rct.Y + 2, 20, rct.Height - 4)
                     e.Graphics.DrawRectangle(Pens.Black, rct2)
                     Dim clrFill As Color = Color.FromName(Me.Items(e.Index).ToString)
-                    e.Graphics.FillRectangle(New SolidBrush(clrFill), rct2)
+                    Using sb As New SolidBrush(clrFill)
+                        e.Graphics.FillRectangle(sb, rct2)
+                    End Using
                     rct.X = rct.X + 25
             End Select
 
@@ -323,6 +327,7 @@ Imports System.Windows.Forms.Design
                         e.Graphics.DrawLine(p, rct.Right, rct.Top, rct.Right, rct.Bottom)
                     End If
                 Next
+                p.Dispose()
             End If
         Catch ex As Exception
             Throw New Exception("IXRORIOComboBox.OnDrawItem() " & ex.Message)

@@ -26,6 +26,7 @@ Partial Class Marquee
         'TimTimer
         '
         Me.TimTimer.Enabled = True
+        Me.TimTimer.Interval = 50
         '
         'Marquee
         '

@@ -115,11 +115,15 @@ Public Class Marquee
             sz = g.MeasureString(Me.m_MarqueeText, Me.Font)
             ' The shadow is drawn first, 3 px up and left, so the real text paints over it. Both
             ' are centred vertically by half the measured text height.
-            g.DrawString(Me.m_MarqueeText, Me.Font, New SolidBrush(Me.m_ShadowColor), (startPosition - 3), CDbl((CDbl((Me.Height / 2)) - (sz.Height / 2)) - 3))
+            Using sb As New SolidBrush(Me.m_ShadowColor)
+                g.DrawString(Me.m_MarqueeText, Me.Font, sb, (startPosition - 3), CDbl((CDbl((Me.Height / 2)) - (sz.Height / 2)) - 3))
+            End Using
         End If
         'Draw out the actual text
         sz = g.MeasureString(Me.m_MarqueeText, Me.Font)
-        g.DrawString(Me.m_MarqueeText, Me.Font, New SolidBrush(Me.ForeColor), startPosition, CDbl((CDbl((Me.Height / 2)) - (sz.Height / 2))))
+        Using sb As New SolidBrush(Me.ForeColor)
+            g.DrawString(Me.m_MarqueeText, Me.Font, sb, startPosition, CDbl((CDbl((Me.Height / 2)) - (sz.Height / 2))))
+        End Using
     End Sub
 
     Private Sub TimTimer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimTimer.Tick

@@ -65,6 +65,7 @@ Public NotInheritable Class SageLine50
     Public Function Open(ByVal dsnString As String, ByVal showSuccessMsg As Boolean) As Boolean
         Try
             m_DSNString = dsnString
+            If m_Connection IsNot Nothing Then m_Connection.Dispose()
             m_Connection = New OdbcConnection()
             m_Connection.ConnectionString = m_DSNString
             m_Connection.Open()
@@ -107,8 +108,9 @@ Public NotInheritable Class SageLine50
             'Fill our DataTable with records from our SQL statement
             Dim odbcCmd As New OdbcCommand(sqlStr, m_Connection)
             Dim da As OdbcDataAdapter = New OdbcDataAdapter(odbcCmd)
-            da.Fill(dt)
             dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
             da.Dispose()
             If addBlankLine Then
                 ' The blank row goes first and is included in the count, so 3 fetched rows

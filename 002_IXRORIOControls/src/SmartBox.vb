@@ -432,17 +432,17 @@ Imports System.Text.RegularExpressions
                         ' TextBox width of 134.
                         .Left = Me.Width - .Width + 1
                         .Visible = True
-                        ' Shown but disabled by default. It is enabled for FolderBox, and for
-                        ' StringBox only when CharacterCasing is Normal.
+                        ' Shown but disabled by default. Unless the box is ReadOnly, it is enabled
+                        ' for FolderBox, and for StringBox only when CharacterCasing is Normal.
                         .Enabled = False
                         Select Case BoxType
                             Case Enums.SmartBoxInputType.StringBox
                                 If CharacterCasing = Enums.SmartBoxCharacterCasing.Normal Then
-                                    .Enabled = True
+                                    .Enabled = Not [ReadOnly]
                                 End If
 
                             Case Enums.SmartBoxInputType.FolderBox
-                                .Enabled = True
+                                .Enabled = Not [ReadOnly]
                         End Select
                     End With
                 End If
@@ -620,7 +620,7 @@ Imports System.Text.RegularExpressions
             End Select
         End If
         'No Errors Or Not Keydown Command
-        MyBase.ProcessCmdKey(msg, keyData)
+        Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
 
     Private Sub TextBox_KeyDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox.KeyDown
@@ -792,9 +792,9 @@ Imports System.Text.RegularExpressions
                 'Pad Leading Zeros If Required
                 If formatText Or [ReadOnly] Then
                     ' Pads to MaxLength with zeros, counting every character: "12.35" with
-                    ' MaxLength 6 becomes "012.35".
+                    ' MaxLength 6 becomes "012.35", and "-5" with MaxLength 4 becomes "-005".
                     If PadLeadingZeros And TextBox.Text.Length < MaxLength Then
-                        TextBox.Text = New String("0"c, MaxLength - TextBox.Text.Length) & TextBox.Text
+                        TextBox.Text = TextBox.Text.Insert(If(Value < 0, 1, 0), New String("0"c, MaxLength - TextBox.Text.Length))
                     End If
                 End If
 
@@ -847,7 +847,7 @@ Imports System.Text.RegularExpressions
             CurrentCasing = CharacterCasing
         End If
         If HideButton = False Then
-            Dim ButtonToolTip As New System.Windows.Forms.ToolTip
+            Static ButtonToolTip As New System.Windows.Forms.ToolTip
             ButtonToolTip.ShowAlways = True
             ButtonToolTip.ReshowDelay = 0
             ButtonToolTip.AutomaticDelay = 0
@@ -903,7 +903,9 @@ Imports System.Text.RegularExpressions
                     Dim MaxValue As Decimal = MaximumValue
 
                     'If There Is No Maximum Allowed Value Specified Use The TextBox MaxLength Instead
-                    If MaximumValue = 0 Then
+                    If MaximumValue = 0 AndAlso MaxLength = 0 Then
+                        MaxValue = Decimal.MaxValue
+                    ElseIf MaximumValue = 0 Then
                         Dim TmpVal As String
                         If DecimalPlaces = 0 Then
                             TmpVal = New String("9"c, MaxLength)
@@ -915,7 +917,6 @@ Imports System.Text.RegularExpressions
                                 TmpVal &= New String("9"c, DecimalPlaces)
                             End If
                         End If
-                        ' An empty TmpVal fails to parse and leaves MaxValue at 0.
                         Decimal.TryParse(TmpVal, MaxValue)
                     End If
 

@@ -217,17 +217,19 @@ Public Class SmartComboBox
 
 	Protected Overrides Sub OnKeyDown(e As KeyEventArgs)
 		'add functionality to clear the last selection
+		MyBase.OnKeyDown(e)
 		Select Case e.KeyCode
 			' Escape and Delete select the first row, index 0, rather than clearing the
-			' selection.
+			' selection. An empty list has no row to select.
 			Case Keys.Escape, Keys.Delete
-				Me.SelectedIndex = 0
+				If Me.Items.Count > 0 Then Me.SelectedIndex = 0
 				e.Handled = True
 		End Select
 	End Sub
 
 	Protected Overrides Sub OnKeyPress(e As KeyPressEventArgs)
 		'this function allows true input it just replaces the key that was pressed with the first character that was found
+		MyBase.OnKeyPress(e)
 		If Me.m_AllowInput Then 'let it type
 			If Me.m_InputUpperCase Then 'only string data allowed in this one can be problematic in some instances
 				e.KeyChar = Char.ToUpper(e.KeyChar)
@@ -295,6 +297,7 @@ Public Class SmartComboBox
 				If Me.m_SpecialFill = Enums.FillWith.KnownColors Then
 					'don't draw background or add separators if in colorfill mode
 					Dim c As Color = Color.FromName(dr.Item(0).ToString)
+					sb.Dispose()
 					sb = New SolidBrush(c)
 					' GetBrightness is the HSL lightness from 0 to 1. Navy (0,0,128) gives
 					' about 0.25, which is below 0.6, so the text is white.
@@ -345,6 +348,8 @@ Public Class SmartComboBox
 					End If
 				End If
 			Next
+			p.Dispose()
+			sb.Dispose()
 		Catch ex As Exception
 			Throw New Exception("SmartComboBox.OnDrawItem() " & ex.Message)
 		End Try
@@ -746,6 +751,8 @@ Public Class SmartFileName
 				s = System.IO.Path.GetFileName(s)
 			End If
 			TextRenderer.DrawText(e.Graphics, s, Me.Font, r, fColor, Me.TA)
+			p.Dispose()
+			sb.Dispose()
 		Catch ex As Exception
 			Throw New Exception("SmartFileName.OnDrawItem() " & ex.Message)
 		End Try

@@ -43,7 +43,7 @@ Public Class SmartGrid : Inherits DataGridView
   ' THIS HANDLER PREVENTS A DIALOG BOX DISPLAYING WHEN AN INVALID VALUE IS ENTERED (ERROR SUPPRESSION)
   Private Sub DataGridView_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles Me.DataError
   	' CLEAR THE BAD ENTRY THAT CAUSED THE ERROR
-  	Rows(CurrentCellAddress.Y).Cells(CurrentCellAddress.X).Value = ""
+  	Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
   	' Any handler on DataError stops the grid's default dialog. The bad entry has already been
   	' replaced with "".
   	e.Cancel = False
@@ -132,6 +132,7 @@ Public Class SmartGrid : Inherits DataGridView
             Columns.Add(col)
           Case Else
             MsgBox("ERROR - Invalid Column Type '" & rowVals(i, 0).ToString & "' In SmartGrid.DgvSetup", MsgBoxStyle.Critical, Common.OEMNAME)
+            Continue For
         End Select
 
         With columns(Columns.Count - 1)                'Set Col Aligmnt, Width, Caption, Format
@@ -202,12 +203,12 @@ Public Class SmartGrid : Inherits DataGridView
 
       End Select
       ClearSelection()
-      Enabled = True
 
       ' Nudging the width forces a re-layout and leaves the net width unchanged.
       Width = Width + 1  'FIX FOR BUG IN DATAGRIDVIEW
       Width = Width - 1
     End If
+    Enabled = True
   End Sub
 
 End Class

@@ -78,8 +78,7 @@ Public Class SmartList
       ch.Text = colVals(i, 1).ToString            'Column Heading/Caption
       Dim w As String = colVals(i, 2).ToString
       Dim n As Int32 = ch.Width
-      Int32.TryParse(w, n)
-      ch.Width = n
+      If Int32.TryParse(w, n) Then ch.Width = n
       ch.TextAlign = DirectCast(colVals(i, 3), HorizontalAlignment)    'Column Alignment
       ' Tag is always a string, never Nothing, because Fill, FillEx and Sort call Tag.ToString on
       ' every column.
@@ -99,9 +98,8 @@ Public Class SmartList
     If Columns.Count = 0 Then SetupFromDatatable(dt)
     For Each dr As DataRow In dt.Rows
       Dim s As String = dr(0).ToString
-      ' The value goes through its text and back through CDate, so that text must parse as a date
-      ' in the current culture.
-      If dr.Table.Columns(0).DataType Is GetType(Date) Then s = Format(CDate(s), Me.Columns(0).Tag.ToString)
+      ' The value goes through its text and back through CDate; a null date stays empty.
+      If dr.Table.Columns(0).DataType Is GetType(Date) AndAlso IsDate(s) Then s = Format(CDate(s), Me.Columns(0).Tag.ToString)
       Dim lvi As New ListViewItem(s)
       For i As Int32 = 1 To dt.Columns.Count - 1
         ' An empty format shows the raw text, with no blanking of zeros.

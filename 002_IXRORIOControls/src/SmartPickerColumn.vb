@@ -18,7 +18,7 @@ Public Class DGVSmartPickerColumn : Inherits DataGridViewColumn
       Return MyBase.CellTemplate
     End Get
     Set(ByVal value As DataGridViewCell)
-      If value IsNot Nothing AndAlso Not value.[GetType]().IsAssignableFrom(GetType(DGVSmartPickerCell)) Then
+      If value IsNot Nothing AndAlso Not GetType(DGVSmartPickerCell).IsAssignableFrom(value.[GetType]()) Then
         Throw New InvalidCastException("Must be a DGVSmartPickerCell")
       End If
       MyBase.CellTemplate = value

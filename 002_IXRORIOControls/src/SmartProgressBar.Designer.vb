@@ -5,6 +5,7 @@ Partial Class SmartProgressBar
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso components IsNot Nothing Then
             components.Dispose()
+            m_BarBrush.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

@@ -140,6 +140,14 @@ Public Class SmartProgressBar
         ' Draw The Text (Outside The Vertival Bar On The Background)
         e.Graphics.Clip = rOutside
         TextRenderer.DrawText(e.Graphics, m_Percentage & "%", Font, m_DrawingRectangle, m_TextColor, m_TextAlign)
+        rInside.Dispose()
+        rOutside.Dispose()
+    End Sub
+
+    Protected Overrides Sub OnResize(ByVal e As EventArgs)
+        MyBase.OnResize(e)
+        ' A size set by layout, docking or the designer bypasses the shadowed Width and Height.
+        SetupControl()
     End Sub
 
     ''' <summary>
@@ -153,6 +161,8 @@ Public Class SmartProgressBar
         Me.BackColor = Color.LightGray
         ' Calculate The "Factor"
         m_Factor = 100 / Me.Maximum
+        m_Percentage = Convert.ToInt32(MyBase.Value * m_Factor)
+        m_BarBrush.Dispose()
         m_BarBrush = New SolidBrush(MyBase.ForeColor)
         ' The drawing area sits 2 pixels inside each edge. Example: a 100x20 control gives a 96x16
         ' rectangle at (2,2).

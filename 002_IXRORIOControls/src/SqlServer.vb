@@ -187,9 +187,9 @@ Public NotInheritable Class SqlServer
             End If
             Return True
         Catch ex
-            ' Failures are reported in a message box with the full connection string, and False is
-            ' returned instead of an exception.
-            MsgBox("Error Opening SQL Server: " & vbCr & vbCr & m_ConnectionString & vbCr & vbCr & ex.Message, MsgBoxStyle.Critical, Common.OEMNAME)
+            ' Failures are reported in a message box with the connection string, less its password,
+            ' and False is returned instead of an exception.
+            MsgBox("Error Opening SQL Server: " & vbCr & vbCr & Replace(m_ConnectionString, ";Password=" & m_Password & ";", ";") & vbCr & vbCr & ex.Message, MsgBoxStyle.Critical, Common.OEMNAME)
             Return False
         End Try
     End Function
@@ -227,10 +227,9 @@ Public NotInheritable Class SqlServer
             da = New SqlDataAdapter(sqlStr, m_Connection)
             ' Clearing first keeps rows from an earlier fill from piling up; the columns stay.
             dt.Clear()
-            da.Fill(dt)
-            ' dt is handed back still in load mode, with notifications, index upkeep and
-            ' constraints suspended until the caller calls EndLoadData.
             dt.BeginLoadData()
+            da.Fill(dt)
+            dt.EndLoadData()
             Return dt.Rows.Count
         Catch ex As Exception
             Throw New Exception("SqlServer:FillDataTable: " & sqlStr & vbCr & vbCr & ex.Message)
@@ -633,7 +632,7 @@ Public NotInheritable Class SqlServer
             ' CreateDb gives them; a backup with other logical names will not restore. REPLACE
             ' overwrites the existing database, and m_MdfPath and m_LdfPath must already be set by
             ' Open or LocateDb.
-            Dim Sql As String = "RESTORE DATABASE " & m_DatabaseName & " FROM DISK='" & Replace(fromFile, "'", "''") & "' WITH MOVE '" & m_DatabaseName & "' To '" & m_MdfPath & "', MOVE '" & m_LogName & "'  To '" & m_LdfPath & "', REPLACE"
+            Dim Sql As String = "RESTORE DATABASE " & m_DatabaseName & " FROM DISK='" & Replace(fromFile, "'", "''") & "' WITH MOVE '" & m_DatabaseName & "' To '" & Replace(m_MdfPath, "'", "''") & "', MOVE '" & m_LogName & "'  To '" & Replace(m_LdfPath, "'", "''") & "', REPLACE"
             Return ExecuteCmd(Sql)
         Catch ex As Exception
             Throw New Exception("RestoreDb: " & vbCr & vbCr & ex.Message)
@@ -801,9 +800,9 @@ Public NotInheritable Class SqlServer
     Public Function AttachDb() As Integer
         Return ExecuteCmd("CREATE DATABASE " & m_DatabaseName & " " & _
                           "ON     " & _
-                          "(FILENAME='" & m_MdfPath & "') " & _
+                          "(FILENAME='" & Replace(m_MdfPath, "'", "''") & "') " & _
                           "LOG ON " & _
-                          "(FILENAME='" & m_LdfPath & "') " & _
+                          "(FILENAME='" & Replace(m_LdfPath, "'", "''") & "') " & _
                           "FOR ATTACH")
     End Function
 #End Region
@@ -817,9 +816,9 @@ Public NotInheritable Class SqlServer
         ' CompactDb refer to.
         ExecuteCmd("CREATE DATABASE  " & m_DatabaseName & " " & _
                    "ON PRIMARY " & _
-                   "(NAME=" & m_DatabaseName & ", FILENAME='" & m_MdfPath & "',SIZE=5MB,   MAXSIZE=UNLIMITED, FILEGROWTH=512KB) " & _
+                   "(NAME=" & m_DatabaseName & ", FILENAME='" & Replace(m_MdfPath, "'", "''") & "',SIZE=5MB,   MAXSIZE=UNLIMITED, FILEGROWTH=512KB) " & _
                    "LOG ON     " & _
-                   "(NAME=" & m_LogName & ", FILENAME='" & m_LdfPath & "',SIZE=512KB, MAXSIZE=UNLIMITED, FILEGROWTH=32KB)")
+                   "(NAME=" & m_LogName & ", FILENAME='" & Replace(m_LdfPath, "'", "''") & "',SIZE=512KB, MAXSIZE=UNLIMITED, FILEGROWTH=32KB)")
         ExecuteCmd("ALTER DATABASE " & m_DatabaseName & " SET RECOVERY SIMPLE")
         ' With AUTO_CLOSE off the database stays open when the last user leaves, so the next
         ' connection avoids the startup cost.

@@ -71,23 +71,29 @@ Public Class TerminalServices
 
 							' and return the IP Address
 							NewRow("WTSClientAddress") = oWTS_CLIENT_ADDRESS.bAddress(2) & "." & oWTS_CLIENT_ADDRESS.bAddress(3) & "." & oWTS_CLIENT_ADDRESS.bAddress(4) & "." & oWTS_CLIENT_ADDRESS.bAddress(5)
+							Api32.WTSFreeMemory(pBuffer)
 
 						End If
 
 						If Api32.WTSQuerySessionInformation(IntPtr_Server, oWTS_SESSION_INFO.iSessionID, WTS_INFO_CLASS.WTSDomainName, pBuffer, iReturned) Then
 							NewRow("WTSDomainName") = Marshal.PtrToStringAnsi(pBuffer)
+							Api32.WTSFreeMemory(pBuffer)
 						End If
 						If Api32.WTSQuerySessionInformation(IntPtr_Server, oWTS_SESSION_INFO.iSessionID, WTS_INFO_CLASS.WTSUserName, pBuffer, iReturned) Then
 							NewRow("WTSUserName") = Marshal.PtrToStringAnsi(pBuffer)
+							Api32.WTSFreeMemory(pBuffer)
 						End If
 						If Api32.WTSQuerySessionInformation(IntPtr_Server, oWTS_SESSION_INFO.iSessionID, WTS_INFO_CLASS.WTSClientDirectory, pBuffer, iReturned) Then
 							NewRow("WTSClientDirectory") = Marshal.PtrToStringAnsi(pBuffer)
+							Api32.WTSFreeMemory(pBuffer)
 						End If
 						If Api32.WTSQuerySessionInformation(IntPtr_Server, oWTS_SESSION_INFO.iSessionID, WTS_INFO_CLASS.WTSInitialProgram, pBuffer, iReturned) Then
 							NewRow("WTSInitialProgram") = Marshal.PtrToStringAnsi(pBuffer)
+							Api32.WTSFreeMemory(pBuffer)
 						End If
 						If Api32.WTSQuerySessionInformation(IntPtr_Server, oWTS_SESSION_INFO.iSessionID, WTS_INFO_CLASS.WTSApplicationName, pBuffer, iReturned) Then
 							NewRow("WTSApplicationName") = Marshal.PtrToStringAnsi(pBuffer)
+							Api32.WTSFreeMemory(pBuffer)
 						End If
 
 						RetVal.Rows.Add(NewRow)

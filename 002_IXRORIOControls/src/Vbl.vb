@@ -155,6 +155,8 @@ Public Class Vbl
             p.StartInfo.UseShellExecute = False
             p.StartInfo.RedirectStandardOutput = True
             p.Start()
+            ' The output is read to its end, or a child that fills the pipe would wait for ever.
+            p.StandardOutput.ReadToEnd()
             p.WaitForExit()
             ShellAndWait = p.ExitCode
         Catch ex As Exception
@@ -187,6 +189,7 @@ Public Class Vbl
             ' An empty value name reads the key's default value. A missing key leaves rkey as
             ' Nothing, so the call throws and the catch returns the "not installed" text.
             EmailClient = rkey.GetValue(EmailClient, "DEFAULT-VALUE")
+            rkey.Close()
         Catch ex As Exception
             EmailClient = "(No Email Client Installed)"
         End Try
@@ -294,7 +297,7 @@ Public Class Vbl
         End If
         If File.Exists(S) Then
             Dim fvi As FileVersionInfo = FileVersionInfo.GetVersionInfo(S)
-            fVersion = fvi.FileVersion.ToString
+            If fvi.FileVersion IsNot Nothing Then fVersion = fvi.FileVersion.ToString
         End If
         If incFileName Then
             Return Path.GetFileName(S) & ", v" & fVersion
@@ -411,9 +414,10 @@ Public Class Vbl
             End While
         Catch ex As Exception
             Throw New Exception(ex.ToString)
+        Finally
+            tfp.Close()
+            tfp.Dispose()
         End Try
-        tfp.Close()
-        tfp.Dispose()
         Return dt
     End Function
     ''' <summary>
@@ -432,16 +436,17 @@ Public Class Vbl
         Dim strConn As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDir & ";Extended Properties=""" & _
                                 "text;HDR=Yes;FMT=Delimited"""
         Try
-            Dim db As New OleDbConnection(strConn)
-            Dim da As New OleDbDataAdapter
-            ' orderClause is placed into the SQL text as it stands, so it must be a valid column
-            ' expression. An empty value leaves "ORDER BY" with nothing after it, and the query
-            ' fails.
-            Dim cmd As New OleDbCommand("SELECT * FROM [" & strFile & "] ORDER BY " & orderClause, db)
-            db.Open()
-            da.SelectCommand = cmd
-            da.Fill(dt)
-            db.Close()
+            Using db As New OleDbConnection(strConn)
+                Dim da As New OleDbDataAdapter
+                ' orderClause is placed into the SQL text as it stands, so it must be a valid column
+                ' expression. An empty value leaves "ORDER BY" with nothing after it, and the query
+                ' fails.
+                Dim cmd As New OleDbCommand("SELECT * FROM [" & strFile & "] ORDER BY " & orderClause, db)
+                db.Open()
+                da.SelectCommand = cmd
+                da.Fill(dt)
+                db.Close()
+            End Using
         Catch ex As Exception
             ' Only the message of the inner exception is kept, not its stack trace.
             Throw New Exception("CreateTableFromCSV: " & ControlChars.Cr & ControlChars.Cr & ex.Message)
@@ -530,7 +535,8 @@ Public Class Vbl
             Dim Is64Bit As Integer
             ' Any exception from this call is swallowed and the result stays False.
             Api32.IsWow64Process(Api32.GetCurrentProcess(), Is64Bit)
-            Result = (Is64Bit <> 0)
+            ' Only a 32-bit process runs under WOW64; a 64-bit process runs on a 64-bit system.
+            Result = (Is64Bit <> 0) OrElse Environment.Is64BitProcess
         Catch ex As Exception
         End Try
         Return Result
@@ -847,7 +853,9 @@ Public Class Vbl
     Shared Function ResizeBmp(ByVal resourceName As String, ByVal resourceAssembly As Reflection.Assembly,
                               ByVal scaleFactor As Double) As Bitmap
         Try
-            Return ResizeBmp(LoadResourceBmp(resourceName, resourceAssembly), scaleFactor)
+            Using bmSource As Bitmap = LoadResourceBmp(resourceName, resourceAssembly)
+                Return ResizeBmp(bmSource, scaleFactor)
+            End Using
         Catch ex As Exception
             Throw New Exception(ex.ToString & " (" & resourceName & ")")
         End Try
@@ -860,6 +868,7 @@ Public Class Vbl
                                               CInt(bmSource.Height * scaleFactor))
             Dim gDest As Graphics = Graphics.FromImage(bmDest)
             gDest.DrawImage(bmSource, 0, 0, bmDest.Width + 1, bmDest.Height + 1)
+            gDest.Dispose()
             Return bmDest
         Catch ex As Exception
             Throw New Exception(ex.ToString)
@@ -921,6 +930,7 @@ Public Class Vbl
         Dim dt As New DataTable
         Try
             With dt
+                .BeginLoadData()
                 ' A value with no case here returns an empty table with no columns.
                 Select Case specialFill
                     Case Enums.FillWith.InstalledPrinters
@@ -962,9 +972,8 @@ Public Class Vbl
                         ' and may differ between calls.
                         Dim ldt As DataTable = System.Data.Sql.SqlDataSourceEnumerator.Instance.GetDataSources
                         For Each row As DataRow In ldt.Rows
-                            ' The backslash is always added, so a default instance with no
-                            ' instance name appears as "SERVER\".
-                            .Rows.Add(New String() {row.Item("ServerName").ToString & "\" & _
+                            ' A default instance has no instance name, and so no backslash.
+                            .Rows.Add(New String() {row.Item("ServerName").ToString & If(row.Item("InstanceName").ToString = "", "", "\") & _
                                                     row.Item("InstanceName").ToString})
                         Next
                     Case Enums.FillWith.Countries
@@ -996,7 +1005,7 @@ Public Class Vbl
                             dt.Rows.Add(dr)
                         Next
                 End Select
-                .BeginLoadData()
+                .EndLoadData()
             End With
         Catch ex As Exception
             Throw New Exception("FillTable: " & ex.ToString)
