@@ -3,8 +3,8 @@ Imports System.Windows.Forms
 Imports System.Drawing
 
 ''' <summary>
-''' Editing control that a DataGridView hosts for DGVSmartBoxColumn cells. Values pass as strings in
-''' CustomFormat, and an unchecked picker means DBNull.
+''' Editing control that a DataGridView hosts for DGVSmartPickerColumn cells. Values pass as strings
+''' in CustomFormat, and an unchecked picker means DBNull.
 ''' </summary>
 Friend Class DGVSmartPickerEditingControl
     Inherits SmartPicker
@@ -148,7 +148,7 @@ Public Class DGVSmartBoxColumn
 
     Public Overrides Property CellTemplate() As DataGridViewCell
         Get
-            Return CType(MyBase.CellTemplate, DataGridViewCell)
+            Return MyBase.CellTemplate
         End Get
         Set(ByVal value As DataGridViewCell)
             'Ensure that the cell used for the template is a DGVSmartBoxCell.

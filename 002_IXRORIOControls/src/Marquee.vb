@@ -37,8 +37,7 @@ Public Class Marquee
     Category("Marquee Properties")>
     Public Property MarqueeText() As String
         Get
-            Dim x As String = Me.m_MarqueeText
-            Return x
+            Return Me.m_MarqueeText
         End Get
         Set(ByVal Value As String)
             Me.m_MarqueeText = Value
@@ -50,8 +49,7 @@ Public Class Marquee
     Category("Marquee Properties")>
     Public Property ScrollSpeed() As Integer
         Get
-            Dim x As Integer = Me.m_ScrollSpeed
-            Return x
+            Return Me.m_ScrollSpeed
         End Get
         Set(ByVal Value As Integer)
             ' Clamped to 1..10. The interval is speed × 10 ms, so a larger value scrolls slower: 1
@@ -72,8 +70,7 @@ Public Class Marquee
     Category("Marquee Properties")>
     Public Property TextShadow() As Boolean
         Get
-            Dim x As Boolean = Me.m_TextShadow
-            Return x
+            Return Me.m_TextShadow
         End Get
         Set(ByVal Value As Boolean)
             Me.m_TextShadow = Value
@@ -85,8 +82,7 @@ Public Class Marquee
     Category("Marquee Properties")>
     Public Property ShadowColor() As Color
         Get
-            Dim x As Color = Me.m_ShadowColor
-            Return x
+            Return Me.m_ShadowColor
         End Get
         Set(ByVal Value As Color)
             Me.m_ShadowColor = value
@@ -105,7 +101,6 @@ Public Class Marquee
     End Sub
 
     Private Sub OnPaint(ByVal sender As System.Object, ByVal e As PaintEventArgs)
-        Dim tmp As String = Me.m_MarqueeText
         Dim g As Graphics = e.Graphics
         'Set the smoothing mode to high for nicer text
         g.SmoothingMode = SmoothingMode.HighQuality
@@ -116,13 +111,13 @@ Public Class Marquee
             ' The shadow is drawn first, 3 px up and left, so the real text paints over it. Both
             ' are centred vertically by half the measured text height.
             Using sb As New SolidBrush(Me.m_ShadowColor)
-                g.DrawString(Me.m_MarqueeText, Me.Font, sb, (startPosition - 3), CDbl((CDbl((Me.Height / 2)) - (sz.Height / 2)) - 3))
+                g.DrawString(Me.m_MarqueeText, Me.Font, sb, (startPosition - 3), Me.Height / 2 - sz.Height / 2 - 3)
             End Using
         End If
         'Draw out the actual text
         sz = g.MeasureString(Me.m_MarqueeText, Me.Font)
         Using sb As New SolidBrush(Me.ForeColor)
-            g.DrawString(Me.m_MarqueeText, Me.Font, sb, startPosition, CDbl((CDbl((Me.Height / 2)) - (sz.Height / 2))))
+            g.DrawString(Me.m_MarqueeText, Me.Font, sb, startPosition, Me.Height / 2 - sz.Height / 2)
         End Using
     End Sub
 

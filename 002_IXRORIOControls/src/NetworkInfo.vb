@@ -78,11 +78,10 @@ Public NotInheritable Class NetworkInfo
         Catch ex As Exception
             Throw New Exception("Result: " & rc & " " & ex.Message.ToString() & " In NetworkInfo.LoadInformation")
         Finally
-            Dim x As IntPtr = IntPtr.Zero
             ' The buffer comes from the network API and must be released with
             ' NetApiBufferFree. This runs on both success and failure, but only once a buffer
             ' has been set.
-            If Not x.Equals(pBuffer) Then Api32.NetApiBufferFree(pBuffer)
+            If Not IntPtr.Zero.Equals(pBuffer) Then Api32.NetApiBufferFree(pBuffer)
         End Try
     End Sub
 

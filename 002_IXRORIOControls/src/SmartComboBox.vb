@@ -618,13 +618,9 @@ Public Class SmartFileName
 		End Get
 		Set(value As Boolean)
 			' Enabled shows white and disabled shows the system control colour.
-			Dim ENABLE As Boolean = True
 			MyBase.Enabled = value
 			If value Then
-				Select Case value
-					Case ENABLE
-						Me.BackColor = Color.White
-				End Select
+				Me.BackColor = Color.White
 			Else
 				Me.BackColor = SystemColors.Control
 			End If
